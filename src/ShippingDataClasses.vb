@@ -306,7 +306,7 @@ Public Class _PConsigneeData
     Private _LocationID As String = ""
 
     ''' <summary>
-    ''' Friend, like AddressDetails and its NormalizeFields, so it can be reached only inside
+    ''' Friend, like AddressDetails and its SanitizeXmlFields, so it can be reached only inside
     ''' this assembly.
     ''' </summary>
     Friend _address As AddressDetails = New AddressDetails
@@ -328,7 +328,7 @@ Public Class _PConsigneeData
         End Get
         Set(ByVal Value As String)
             ' AddressDetails trims and uppercases, so the value read back can differ from the
-            ' one set. For US addresses, NormalizeFields later reduces it to digits.
+            ' one set. For US addresses, SanitizeXmlFields later reduces it to digits.
             If Not IsNothing(Value) Then _address.PostalCode = Value
         End Set
     End Property
@@ -662,7 +662,7 @@ End Class
 ''' <summary>
 ''' Holds one address for each container that embeds it. The text setters ignore Nothing and
 ''' trim and uppercase everything else. CountryCode goes through ResolveStateAlias instead.
-''' NormalizeFields then rewrites the stored values, so the properties read back normalized
+''' SanitizeXmlFields then rewrites the stored values, so the properties read back normalized
 ''' afterwards.
 ''' </summary>
 Friend Class AddressDetails
@@ -681,7 +681,7 @@ Friend Class AddressDetails
     ''' stored text rather than escaped entities. The comparisons are exact and case-sensitive.
     ''' Any country other than "US" or "CA" gets escaping only.
     ''' </summary>
-    Friend Sub NormalizeFields()
+    Friend Sub SanitizeXmlFields()
         If _CountryCode = "US" Then
             _StateProvinceCode = UpsShippingHelpers.ResolveCityAlias(_StateProvinceCode)
             TruncateUSZIPCode()
@@ -705,9 +705,9 @@ Friend Class AddressDetails
         _PostalCode = ShippingUtilities.ExtractDigits(_PostalCode)
         ' The nine-digit form is tried before the five-digit one, so a full nine-digit code is
         ' not cut down to five. If neither matches, the digit-only string is left in place.
-        If ShippingUtilities.ExtractNineDigit(_PostalCode) Then
+        If ShippingUtilities.IsValidNineDigit(_PostalCode) Then
             _PostalCode = ShippingUtilities.ExtractNineDigit(_PostalCode)
-        ElseIf ShippingUtilities.ExtractFiveDigitZip(_PostalCode) Then
+        ElseIf ShippingUtilities.IsValidFiveDigitZip(_PostalCode) Then
             _PostalCode = ShippingUtilities.ExtractFiveDigitZip(_PostalCode)
         End If
     End Sub
@@ -1269,7 +1269,7 @@ Public Class _PSEDForm
     Public ReadOnly Property UltimateConsigneeInformation_Required() As _PUltimateConsigneeData
         Get
             ' Created with the form and never replaced. Its address follows the AddressDetails
-            ' rules, including trim, uppercase and NormalizeFields.
+            ' rules, including trim, uppercase and SanitizeXmlFields.
             Return _UltimateConsigneeInformation
         End Get
     End Property

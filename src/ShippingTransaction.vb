@@ -109,7 +109,7 @@ Public Class ShippingTransaction
     Public Function IsEmailAddressValid(ByVal TargetEmailAddress As String) As Boolean
         If IsNothing(TargetEmailAddress) Then Return False
         ' Nothing returns False before the helper is called.
-        Return ShippingUtilities.IsTargetEmailAddressValid(TargetEmailAddress)
+        Return ShippingUtilities.IsValidEmail(TargetEmailAddress)
     End Function
 
     Private _rsc As New _PReturnServiceContainer

@@ -34,7 +34,7 @@ Public Class UPSShippingTransaction
 	End Enum
 
 	''' <summary>
-	''' Holds whatever GetInternalPackageObject returns, not the caller's Package;
+	''' Holds whatever _GetPackageData returns, not the caller's Package;
 	''' GetPackageDetailFromShipment casts each item back to Package.
 	''' </summary>
 	Friend PackageQueue As New ArrayList
@@ -101,7 +101,7 @@ Public Class UPSShippingTransaction
 	Public Function IsEmailAddressValid(ByVal TargetEmailAddress As String) As Boolean
 
 		If IsNothing(TargetEmailAddress) Then Return False
-		Return ValidateEmailAddress(TargetEmailAddress)
+		Return ShippingUtilities.IsValidEmail(TargetEmailAddress)
 
 	End Function
 
@@ -302,7 +302,7 @@ Public Class UPSShippingTransaction
 		If IsNothing(PackageToAdd) OrElse PackageQueue.Count >= MaxPackageCount Then Return False
 
 		' Entries added straight to PackageQueue skip this Nothing check and the package limit.
-		PackageQueue.Add(PackageToAdd.GetInternalPackageObject)
+		PackageQueue.Add(PackageToAdd._GetPackageData)
 		Return True
 
 	End Function
@@ -322,14 +322,14 @@ Public Class UPSShippingTransaction
 		' a bad index by checking for Nothing.
 		If IsNothing(Index) OrElse Index < 0 OrElse Index >= PackageQueue.Count Then Return New Package
 		Dim obj As Package = CType(PackageQueue.Item(Index), Package)
-		Return obj.GetInternalPackageObject
+		Return obj._GetPackageData
 
 	End Function
 
 	Public Function UpdatePackageInShipment(ByVal Index As Integer, ByVal UpdatedPackage As Package) As Boolean
 
 		If IsNothing(Index) OrElse Index < 0 OrElse Index >= PackageQueue.Count OrElse IsNothing(UpdatedPackage) Then Return False
-		PackageQueue.Item(Index) = UpdatedPackage.GetInternalPackageObject
+		PackageQueue.Item(Index) = UpdatedPackage._GetPackageData
 		Return True
 
 	End Function

@@ -345,7 +345,12 @@ Friend Class LabelPrinter
             If Not IsNothing(value) Then
                 m_strAssignedPrinterName = value.Trim
                 If m_strAssignedPrinterName <> "" Then
-                    PrintDocument1.PrinterSettings.PrinterName = m_strAssignedPrinterName
+                    Try
+                        PrintDocument1.PrinterSettings.PrinterName = m_strAssignedPrinterName
+                    Catch ex As NullReferenceException
+                        ' Mono throws here for a printer it does not list; the name is kept, and
+                        ' IsAssignedPrinterValid reports False.
+                    End Try
                 End If
             End If
 

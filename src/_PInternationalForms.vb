@@ -87,38 +87,12 @@ Public Class _PCOForm
 End Class
 
 Public Class _PCOCommodityContentContainer
-    Private _DescriptionField1 As String = ""
-    Private _DescriptionField2 As String = ""
-    Private _DescriptionField3 As String = ""
+    Inherits _PCommodityDescriptionContainer
     Private _ProductMarksAndNumbers As String = ""
     Private _NumberOfPackages As Integer = 0
     Private _ProductWeightUnitOfMeasure As UPSShippingService.WeightUnitOfMeasure = UPSShippingService.WeightUnitOfMeasure.LBS
     Private _ProductWeight As Decimal = 0
 
-    Public Property DescriptionField1_Required() As String
-        Get
-            Return _DescriptionField1
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField1 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField2() As String
-        Get
-            Return _DescriptionField2
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField2 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField3() As String
-        Get
-            Return _DescriptionField3
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField3 = Value.Trim()
-        End Set
-    End Property
     Public Property ProductMarksAndNumbers() As String
         Get
             Return _ProductMarksAndNumbers
@@ -322,6 +296,7 @@ Public Class _PInvoiceForm
 End Class
 
 Public Class _PInvoiceCommodityContentContainer
+    Inherits _PCommodityDescriptionContainer
     ''' <summary>
     ''' The member name is the unit code written into the request; OTH also sends its description.
     ''' </summary>
@@ -339,9 +314,6 @@ Public Class _PInvoiceCommodityContentContainer
         OTH
     End Enum
 
-    Private _DescriptionField1 As String = ""
-    Private _DescriptionField2 As String = ""
-    Private _DescriptionField3 As String = ""
     Private _ProductQuantity As Integer = 0
     Private _ProductQuantityUnitOfMeasure As ProductQuantityUnitOfMeasures = ProductQuantityUnitOfMeasures.EA
     Private _ProductQuantityUnitOfMeasureDescription As String = ""
@@ -350,30 +322,6 @@ Public Class _PInvoiceCommodityContentContainer
     Private _ProductPartNumber As String = ""
     Private _ProductOriginCountryCode As String = ""
 
-    Public Property DescriptionField1_Required() As String
-        Get
-            Return _DescriptionField1
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField1 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField2() As String
-        Get
-            Return _DescriptionField2
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField2 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField3() As String
-        Get
-            Return _DescriptionField3
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField3 = Value.Trim()
-        End Set
-    End Property
     Public Property ProductQuantity_Required() As Integer
         Get
             Return _ProductQuantity
@@ -498,6 +446,7 @@ Public Class _PNaftaCOForm
 End Class
 
 Public Class _PNaftaCOCommodityContentContainer
+    Inherits _PCommodityDescriptionContainer
     ''' <summary>
     ''' The member name is written as the net cost code.
     ''' </summary>
@@ -526,9 +475,6 @@ Public Class _PNaftaCOCommodityContentContainer
         No3
     End Enum
 
-    Private _DescriptionField1 As String = ""
-    Private _DescriptionField2 As String = ""
-    Private _DescriptionField3 As String = ""
     Private _CommodityCode As String = ""
     Private _ProductOriginCountryCode As String = ""
     Private _JointProductionIndicator As Boolean = False
@@ -539,30 +485,6 @@ Public Class _PNaftaCOCommodityContentContainer
     Private _ProductPreferenceCriteria As ProductPreferenceCriterias = ProductPreferenceCriterias.A
     Private _ProducerInfo As ProducerInfoTypes = ProducerInfoTypes.Yes
 
-    Public Property DescriptionField1_Required() As String
-        Get
-            Return _DescriptionField1
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField1 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField2() As String
-        Get
-            Return _DescriptionField2
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField2 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField3() As String
-        Get
-            Return _DescriptionField3
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField3 = Value.Trim()
-        End Set
-    End Property
     Public Property CommodityCode_Required() As String
         Get
             Return _CommodityCode
@@ -754,6 +676,41 @@ Public Class _PProducerData
         End Get
         Set(ByVal Value As String)
             If Not IsNothing(Value) Then _address.CountryCode = Value
+        End Set
+    End Property
+End Class
+
+''' <summary>
+''' The three description lines shared by the commodity contents of every form; the first is
+''' required, the others are written only when filled in.
+''' </summary>
+Public MustInherit Class _PCommodityDescriptionContainer
+    Private _DescriptionField1 As String = ""
+    Private _DescriptionField2 As String = ""
+    Private _DescriptionField3 As String = ""
+
+    Public Property DescriptionField1_Required() As String
+        Get
+            Return _DescriptionField1
+        End Get
+        Set(ByVal Value As String)
+            If Not IsNothing(Value) Then _DescriptionField1 = Value.Trim()
+        End Set
+    End Property
+    Public Property DescriptionField2() As String
+        Get
+            Return _DescriptionField2
+        End Get
+        Set(ByVal Value As String)
+            If Not IsNothing(Value) Then _DescriptionField2 = Value.Trim()
+        End Set
+    End Property
+    Public Property DescriptionField3() As String
+        Get
+            Return _DescriptionField3
+        End Get
+        Set(ByVal Value As String)
+            If Not IsNothing(Value) Then _DescriptionField3 = Value.Trim()
         End Set
     End Property
 End Class

@@ -2,6 +2,7 @@
 ''' The commodity on an SED form. Unit X needs no Schedule B quantity; every other unit does.
 ''' </summary>
 Public Class _PSEDCommodityContentContainer
+    Inherits _PCommodityDescriptionContainer
     ''' <summary>
     ''' The member name is written as the Schedule B unit code.
     ''' </summary>
@@ -29,9 +30,6 @@ Public Class _PSEDCommodityContentContainer
         Foreign
     End Enum
 
-    Private _DescriptionField1 As String = ""
-    Private _DescriptionField2 As String = ""
-    Private _DescriptionField3 As String = ""
     Private _ProductWeightUnitOfMeasure As UPSShippingService.WeightUnitOfMeasure = UPSShippingService.WeightUnitOfMeasure.LBS
     Private _ProductWeight As Decimal = 0
     Private _VehicleID As String = ""
@@ -41,30 +39,6 @@ Public Class _PSEDCommodityContentContainer
     Private _ExportType As ExportTypes = ExportTypes.Domestic
     Private _ProductTotalValue As Decimal = 0
 
-    Public Property DescriptionField1_Required() As String
-        Get
-            Return _DescriptionField1
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField1 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField2() As String
-        Get
-            Return _DescriptionField2
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField2 = Value.Trim()
-        End Set
-    End Property
-    Public Property DescriptionField3() As String
-        Get
-            Return _DescriptionField3
-        End Get
-        Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _DescriptionField3 = Value.Trim()
-        End Set
-    End Property
     Public Property ProductWeightUnitOfMeasure_Required() As UPSShippingService.WeightUnitOfMeasure
         Get
             Return _ProductWeightUnitOfMeasure

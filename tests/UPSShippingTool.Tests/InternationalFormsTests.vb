@@ -1,24 +1,4 @@
 Public Class InternationalFormsTests
-    ''' <summary>
-    ''' Asserts each message in turn, applying the step after it, then the licence message.
-    ''' </summary>
-    Private Shared Sub AssertSteps(ByVal t As ShippingTransaction, ByVal messages As String(), ByVal steps As Action())
-        For i As Integer = 0 To messages.Length - 1
-            Assert.Equal(messages(i), ConfirmMessage(t))
-            steps(i)()
-        Next
-        Assert.Equal(Locked, ConfirmMessage(t))
-    End Sub
-
-    Private Shared Sub FillSoldTo(ByVal soldTo As _PSoldToContainer)
-        soldTo.CompanyOrName = "Buyer Ltd"
-        soldTo.AttentionTo = "Accounts"
-        soldTo.PhoneNumber = "416 555 0100"
-        soldTo.StreetAddress = "1 King St"
-        soldTo.City = "Toronto"
-        soldTo.CountryCode = "Canada"
-    End Sub
-
     <Fact>
     Public Sub COFormNeedsDescriptionDateAndCarrierFromItselfOrTheSED()
         Dim t As ShippingTransaction = NewDomesticShipment()

@@ -199,19 +199,14 @@ Public Class ShipConfirmTests
         Dim t As ShippingTransaction = NewDomesticShipment()
         Dim pickup As _POnCallAirContainer = t.ShipmentServiceOptions.OnCallAirInformation
         pickup.OnCallAirFlag = True
-        Dim steps As Action() = {
-            Sub() pickup.ContactName_Required = "Dock",
-            Sub() pickup.ContactPhoneNumber_Required = "404-555-0100",
-            Sub() pickup.EarliestTimeReady_Required = "0900",
-            Sub() pickup.LatestTimeReady_Required = "1700",
-            Sub() pickup.PickUpDate_Required = New Date(2026, 12, 20)}
-        Dim messages As String() = {"ON CALL AIR CONTACT NAME IS REQUIRED", "ON CALL AIR CONTACT PHONE NUMBER IS REQUIRED",
-            "ON CALL AIR EARLIEST TIME READY IS REQUIRED", "ON CALL AIR LATEST TIME READY IS REQUIRED", "ON CALL AIR PICK UP DATE IS REQUIRED"}
-        For i As Integer = 0 To steps.Length - 1
-            Assert.Equal(messages(i), ConfirmMessage(t))
-            steps(i)()
-        Next
-        Assert.Equal(Locked, ConfirmMessage(t))
+        AssertSteps(t,
+            {"ON CALL AIR CONTACT NAME IS REQUIRED", "ON CALL AIR CONTACT PHONE NUMBER IS REQUIRED",
+             "ON CALL AIR EARLIEST TIME READY IS REQUIRED", "ON CALL AIR LATEST TIME READY IS REQUIRED", "ON CALL AIR PICK UP DATE IS REQUIRED"},
+            {Sub() pickup.ContactName_Required = "Dock",
+             Sub() pickup.ContactPhoneNumber_Required = "404-555-0100",
+             Sub() pickup.EarliestTimeReady_Required = "0900",
+             Sub() pickup.LatestTimeReady_Required = "1700",
+             Sub() pickup.PickUpDate_Required = New Date(2026, 12, 20)})
         Assert.Equal("4045550100", pickup.ContactPhoneNumber_Required)
     End Sub
 End Class

@@ -65,5 +65,16 @@ Friend Module TestShipments
         Return NewServiceWithCredentials().ShipConfirmTestRequest(transaction).TransactionErrorMessage
     End Function
 
+    ''' <summary>
+    ''' Asserts each message in turn, applying the step after it, then the licence message.
+    ''' </summary>
+    Friend Sub AssertSteps(ByVal t As ShippingTransaction, ByVal messages As String(), ByVal steps As Action())
+        For i As Integer = 0 To messages.Length - 1
+            Assert.Equal(messages(i), ConfirmMessage(t))
+            steps(i)()
+        Next
+        Assert.Equal(Locked, ConfirmMessage(t))
+    End Sub
+
     Friend Const Locked As String = "DLL HAS NOT BEEN UNLOCKED"
 End Module

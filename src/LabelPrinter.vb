@@ -16,7 +16,7 @@ Friend Class LabelPrinter
     End Structure
     <DllImport("winspool.Drv", EntryPoint:="OpenPrinterW", SetLastError:=True, CharSet:=CharSet.Unicode, _
      ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
-    Public Shared Function OpenPrinter(ByVal p0 As String, ByRef p1 As IntPtr, ByVal p2 As Long) As Boolean
+    Public Shared Function OpenPrinter(ByVal p0 As String, ByRef p1 As IntPtr, ByVal p2 As IntPtr) As Boolean
     End Function
     <DllImport("winspool.Drv", EntryPoint:="ClosePrinter", SetLastError:=True, CharSet:=CharSet.Unicode, _
      ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
@@ -69,7 +69,7 @@ Friend Class LabelPrinter
         bSuccess = False
         ' Open the printer.
         Dim dwWritten As Integer
-        If OpenPrinter(m_strAssignedPrinterName, pPrinter, 0) = True Then
+        If OpenPrinter(m_strAssignedPrinterName, pPrinter, IntPtr.Zero) = True Then
             ' Level 1 tells the spooler that pi is a DOC_INFO_1. pOutputFile is left Nothing, so
             ' output goes to the printer's port rather than to a file.
             If StartDocPrinter(pPrinter, 1, pi) = True Then

@@ -120,7 +120,7 @@ Public Class ShipmentResponse
     ''' access, is turned into False.
     ''' </summary>
     Private Function SaveDataToFileBinary(ByVal TargetFile As String, ByVal ByteArray() As Byte) As Boolean
-        Dim FS As FileStream
+        Dim FS As FileStream = Nothing
         Try
             FS = New FileStream(TargetFile, FileMode.Create)
             FS.Write(ByteArray, 0, ByteArray.Length)
@@ -128,6 +128,9 @@ Public Class ShipmentResponse
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            ' Releases the file when Write throws; a second Close after success does nothing.
+            If FS IsNot Nothing Then FS.Close()
         End Try
     End Function
     Friend _internationalShippingNotice As String = ""

@@ -333,11 +333,12 @@ Module ShippingUtilities
             Return ""
         End If
 
-        value = value.Replace("&amp;", "&")
         value = value.Replace("&lt;", "<")
         value = value.Replace("&gt;", ">")
         value = value.Replace("&apos;", "'")
         value = value.Replace("&quot;", """")
+        ' Decoded last, so an escaped entity such as "&amp;lt;" becomes the text "&lt;".
+        value = value.Replace("&amp;", "&")
 
         Return value
 

@@ -995,7 +995,7 @@ Friend Class UpsShipmentProcessor
         beb.LogBuilder.Append("<Service>")
         ' ValidatedServiceCode comes from GetShippingServiceCode and is never empty here, since an
         ' empty code stops the confirm before the request is built.
-        beb.LogBuilder.Append("<Code> " & ValidatedServiceCode & "</Code>")
+        beb.LogBuilder.Append("<Code>" & ValidatedServiceCode & "</Code>")
         beb.LogBuilder.Append("</Service>")
 
         'GRAND TOTAL VALUE
@@ -1224,7 +1224,7 @@ Friend Class UpsShipmentProcessor
             End If
 
             'PACKAGE SERVICE OPTIONS (NODE 4)
-            If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption <> _PDeliveryConfirmationContainer.DeliveryConfirmationOptions.None OrElse _Pkg.ServiceOptions.InsuredMonetaryValue <> 0 OrElse _Pkg.ServiceOptions.CODInformation.CODOptionFlag = True OrElse _Pkg.ServiceOptions.VerbalConfirmation.VerbalConfirmationFlag = True OrElse _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.ReceiverReturnNotificationFlag = True Then
+            If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption <> _PDeliveryConfirmationContainer.DeliveryConfirmationOptions.None OrElse _Pkg.ServiceOptions.InsuredMonetaryValue <> 0 OrElse _Pkg.ServiceOptions.CODInformation.CODOptionFlag = True OrElse _Pkg.ServiceOptions.VerbalConfirmation.VerbalConfirmationFlag = True OrElse _Pkg.ServiceOptions.ShipperReleaseFlag = True OrElse _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.ReceiverReturnNotificationFlag = True Then
                 ' Keep this condition in step with the blocks inside. If a block is added without
                 ' its flag here, its element is never written. If a flag is added without a block,
                 ' an empty PackageServiceOptions element is sent.

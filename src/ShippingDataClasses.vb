@@ -175,7 +175,7 @@ Public Class _PCreditCardContainer
         End Get
         Set(ByVal Value As String)
             ' No Nothing check here. The value goes to AddressDetails.CountryCode, which
-            ' passes it on to ResolveStateAlias without one either.
+            ' passes it on to ResolveCountryAlias without one either.
             _billingAddress.CountryCode = Value
         End Set
     End Property
@@ -485,8 +485,8 @@ Public Class _PBillThirdPartyData
         End Get
         Set(ByVal Value As String)
             ' No Nothing check here, unlike PostalCode and UPSAccountNumber. Whatever
-            ' ResolveStateAlias returns is stored as is.
-            _CountryCode = UpsShippingHelpers.ResolveStateAlias(Value)
+            ' ResolveCountryAlias returns is stored as is.
+            _CountryCode = UpsShippingHelpers.ResolveCountryAlias(Value)
         End Set
     End Property
 
@@ -661,7 +661,7 @@ End Class
 
 ''' <summary>
 ''' Holds one address for each container that embeds it. The text setters ignore Nothing and
-''' trim and uppercase everything else. CountryCode goes through ResolveStateAlias instead.
+''' trim and uppercase everything else. CountryCode goes through ResolveCountryAlias instead.
 ''' SanitizeXmlFields then rewrites the stored values, so the properties read back normalized
 ''' afterwards.
 ''' </summary>
@@ -683,10 +683,10 @@ Friend Class AddressDetails
     ''' </summary>
     Friend Sub SanitizeXmlFields()
         If _CountryCode = "US" Then
-            _StateProvinceCode = UpsShippingHelpers.ResolveCityAlias(_StateProvinceCode)
+            _StateProvinceCode = UpsShippingHelpers.ResolveUSStateAlias(_StateProvinceCode)
             TruncateUSZIPCode()
         ElseIf _CountryCode = "CA" Then
-            _StateProvinceCode = UpsShippingHelpers.ResolveZipAlias(_StateProvinceCode)
+            _StateProvinceCode = UpsShippingHelpers.ResolveCanadaProvinceAlias(_StateProvinceCode)
         End If
 
         ShippingUtilities.EscapeXmlEntities(_CompanyOrName)
@@ -718,8 +718,8 @@ Friend Class AddressDetails
         End Get
         Set(ByVal Value As String)
             ' Unlike the other setters in this class, there is no Nothing check. Value goes
-            ' straight to ResolveStateAlias, and no trim or uppercase is applied here.
-            _CountryCode = UpsShippingHelpers.ResolveStateAlias(Value)
+            ' straight to ResolveCountryAlias, and no trim or uppercase is applied here.
+            _CountryCode = UpsShippingHelpers.ResolveCountryAlias(Value)
         End Set
     End Property
 

@@ -121,8 +121,8 @@ Public Class UPSShippingService
     ''' Processor, credentials and licence checker are created per instance. The lookup tables,
     ''' timeout and proxy settings are shared across instances.
     ''' </summary>
-    Private p_UPSTools As UpsShipmentProcessor
-    Private p_XmlSettings As UPSLicenseCredentials
+    Private p_ShipmentProcessor As UpsShipmentProcessor
+    Private p_Credentials As UPSLicenseCredentials
     Private p_Key As LicenseChecker
     Private p_Version As String
     Private Const p_RegistryBaseString As String = "SOFTWARE\UPSShippingTool\Settings"
@@ -132,13 +132,13 @@ Public Class UPSShippingService
     ''' instance's p_Key. The same p_Key is passed to every service and print call.
     ''' </summary>
     Public Sub New()
-        p_UPSTools = New UpsShipmentProcessor()
-        p_XmlSettings = New UPSLicenseCredentials()
+        p_ShipmentProcessor = New UpsShipmentProcessor()
+        p_Credentials = New UPSLicenseCredentials()
         p_Key = New LicenseChecker("YOUR_LICENSE_KEY_SALT", "SOFTWARE\UPSShippingTool\Settings")
         p_Version = ShippingUtilities.GetAssemblyVersion()
         ' The label printer must exist before any printer property is read. It is created
         ' here, although the field is declared at the end of the class.
-        p_PDFDocumentProducer = New LabelPrinter()
+        p_LabelPrinter = New LabelPrinter()
     End Sub
     ''' <summary>
     ''' The shared constructor runs once, before the first use of the class. Each table must be
@@ -148,25 +148,24 @@ Public Class UPSShippingService
     ''' TypeInitializationException.
     ''' </summary>
     Shared Sub New()
-        s_dacCodesHash = Hashtable.Synchronized(New Hashtable())
-        p_Initialize_DACCodes()
-        ' The helper properties receive these tables under their own names. CountryAliases
-        ' gets the reference codes, CityAliases the US states, StateAliases the countries and
-        ' ZipAliases the Canada provinces. The province check and province lists read
-        ' ZipAliases, so they see the same table as s_canadaProvincesHash.
-        UpsShippingHelpers.CountryAliases = s_dacCodesHash
+        s_referenceCodesHash = Hashtable.Synchronized(New Hashtable())
+        p_Initialize_ReferenceCodes()
+        ' Each table is handed to the helper alias of the same name. The province check and
+        ' province lists read CanadaProvinceAliases, so they see the same table as
+        ' s_canadaProvincesHash.
+        UpsShippingHelpers.ReferenceCodeAliases = s_referenceCodesHash
 
         s_usStatesHash = Hashtable.Synchronized(New Hashtable())
         p_Initialize_USStates()
-        UpsShippingHelpers.CityAliases = s_usStatesHash
+        UpsShippingHelpers.USStateAliases = s_usStatesHash
 
         s_countriesHash = Hashtable.Synchronized(New Hashtable())
         p_Initialize_Countries()
-        UpsShippingHelpers.StateAliases = s_countriesHash
+        UpsShippingHelpers.CountryAliases = s_countriesHash
 
         s_canadaProvincesHash = Hashtable.Synchronized(New Hashtable())
         p_Initialize_CanadaProvinces()
-        UpsShippingHelpers.ZipAliases = s_canadaProvincesHash
+        UpsShippingHelpers.CanadaProvinceAliases = s_canadaProvincesHash
 
     End Sub
     ''' <summary>
@@ -190,9 +189,9 @@ Public Class UPSShippingService
             ' before lookup. Nothing and "" both return False. An abbreviation match uses
             ' ContainsValue, which walks the whole table.
             ProvinceNameOrAbbreviation = ProvinceNameOrAbbreviation.Trim().ToUpper()
-            If UpsShippingHelpers.ZipAliases.ContainsKey(ProvinceNameOrAbbreviation) Then
+            If UpsShippingHelpers.CanadaProvinceAliases.ContainsKey(ProvinceNameOrAbbreviation) Then
                 ProvinceIsSupported = True
-            ElseIf UpsShippingHelpers.ZipAliases.ContainsValue(ProvinceNameOrAbbreviation) Then
+            ElseIf UpsShippingHelpers.CanadaProvinceAliases.ContainsValue(ProvinceNameOrAbbreviation) Then
                 ProvinceIsSupported = True
             End If
         End If
@@ -208,12 +207,12 @@ Public Class UPSShippingService
         Dim ListOfAvailableProvinces As String()
         ListOfAvailableProvinces = New String() {}
 
-        If UpsShippingHelpers.ZipAliases.Keys.Count = 0 Then
+        If UpsShippingHelpers.CanadaProvinceAliases.Keys.Count = 0 Then
             'leave as empty array
         Else
             ' ReDim to Count - 1 yields exactly Count slots, which CopyTo fills from index 0.
-            ReDim ListOfAvailableProvinces(UpsShippingHelpers.ZipAliases.Keys.Count - 1)
-            UpsShippingHelpers.ZipAliases.Keys.CopyTo(ListOfAvailableProvinces, 0)
+            ReDim ListOfAvailableProvinces(UpsShippingHelpers.CanadaProvinceAliases.Keys.Count - 1)
+            UpsShippingHelpers.CanadaProvinceAliases.Keys.CopyTo(ListOfAvailableProvinces, 0)
             System.Array.Sort(ListOfAvailableProvinces)
         End If
         'When no provinces were defined, an empty array is returned
@@ -228,11 +227,11 @@ Public Class UPSShippingService
         Dim ListOfAvailableProvinceAbbrs As String()
         ListOfAvailableProvinceAbbrs = New String() {}
 
-        If UpsShippingHelpers.ZipAliases.Values.Count = 0 Then
+        If UpsShippingHelpers.CanadaProvinceAliases.Values.Count = 0 Then
             'leave as empty array
         Else
-            ReDim ListOfAvailableProvinceAbbrs(UpsShippingHelpers.ZipAliases.Values.Count - 1)
-            UpsShippingHelpers.ZipAliases.Values.CopyTo(ListOfAvailableProvinceAbbrs, 0)
+            ReDim ListOfAvailableProvinceAbbrs(UpsShippingHelpers.CanadaProvinceAliases.Values.Count - 1)
+            UpsShippingHelpers.CanadaProvinceAliases.Values.CopyTo(ListOfAvailableProvinceAbbrs, 0)
             ' Province codes are all distinct, so this array has exactly as many entries as
             ' the name list. It is still sorted on its own, and NL sorts before NS although
             ' NEWFOUNDLAND AND LABRADOR follows NOVA SCOTIA.
@@ -697,39 +696,39 @@ Public Class UPSShippingService
     ''' Private utility function used to fill a hash table with the uniquely identifying reference codes used by this class
     ''' </summary>
     ''' <remarks></remarks>
-    Private Shared Sub p_Initialize_DACCodes()
+    Private Shared Sub p_Initialize_ReferenceCodes()
         ' Friendly names are uppercased on insert so they match input normalized the same way.
         ' Codes are stored as written. Keys must remain unique after uppercasing, since Add
         ' throws on a repeat.
-        s_dacCodesHash.Add("Acct. Rec. Customer Acct.".ToUpper(), "AJ")
-        s_dacCodesHash.Add("Appropriation Number".ToUpper(), "AT")
-        s_dacCodesHash.Add("Bill of Lading Number".ToUpper(), "BM")
-        s_dacCodesHash.Add("COD Number".ToUpper(), "9V")
-        s_dacCodesHash.Add("Dealer Order Number".ToUpper(), "ON")
-        s_dacCodesHash.Add("Department Number".ToUpper(), "DP")
-        s_dacCodesHash.Add("Employer's ID Number".ToUpper(), "EI")
-        s_dacCodesHash.Add("FDA Product Code".ToUpper(), "3Q")
-        s_dacCodesHash.Add("Federal Taxpayer ID No.".ToUpper(), "TJ")
-        s_dacCodesHash.Add("Invoice Number".ToUpper(), "IK")
-        s_dacCodesHash.Add("Manifest Key Number".ToUpper(), "MK")
-        s_dacCodesHash.Add("Model Number".ToUpper(), "MJ")
-        s_dacCodesHash.Add("Part Number".ToUpper(), "PM")
-        s_dacCodesHash.Add("Production Code".ToUpper(), "PC")
-        s_dacCodesHash.Add("Purchase Order Number".ToUpper(), "PO")
-        s_dacCodesHash.Add("Purchase Req. Number".ToUpper(), "RQ")
-        s_dacCodesHash.Add("Return Authorization No.".ToUpper(), "RZ")
-        s_dacCodesHash.Add("Salesperson Number".ToUpper(), "SA")
-        s_dacCodesHash.Add("Serial Number".ToUpper(), "SE")
-        s_dacCodesHash.Add("Social Security Number".ToUpper(), "SY")
-        s_dacCodesHash.Add("Store Number".ToUpper(), "ST")
-        s_dacCodesHash.Add("Transaction Ref. No.".ToUpper(), "TN")
+        s_referenceCodesHash.Add("Acct. Rec. Customer Acct.".ToUpper(), "AJ")
+        s_referenceCodesHash.Add("Appropriation Number".ToUpper(), "AT")
+        s_referenceCodesHash.Add("Bill of Lading Number".ToUpper(), "BM")
+        s_referenceCodesHash.Add("COD Number".ToUpper(), "9V")
+        s_referenceCodesHash.Add("Dealer Order Number".ToUpper(), "ON")
+        s_referenceCodesHash.Add("Department Number".ToUpper(), "DP")
+        s_referenceCodesHash.Add("Employer's ID Number".ToUpper(), "EI")
+        s_referenceCodesHash.Add("FDA Product Code".ToUpper(), "3Q")
+        s_referenceCodesHash.Add("Federal Taxpayer ID No.".ToUpper(), "TJ")
+        s_referenceCodesHash.Add("Invoice Number".ToUpper(), "IK")
+        s_referenceCodesHash.Add("Manifest Key Number".ToUpper(), "MK")
+        s_referenceCodesHash.Add("Model Number".ToUpper(), "MJ")
+        s_referenceCodesHash.Add("Part Number".ToUpper(), "PM")
+        s_referenceCodesHash.Add("Production Code".ToUpper(), "PC")
+        s_referenceCodesHash.Add("Purchase Order Number".ToUpper(), "PO")
+        s_referenceCodesHash.Add("Purchase Req. Number".ToUpper(), "RQ")
+        s_referenceCodesHash.Add("Return Authorization No.".ToUpper(), "RZ")
+        s_referenceCodesHash.Add("Salesperson Number".ToUpper(), "SA")
+        s_referenceCodesHash.Add("Serial Number".ToUpper(), "SE")
+        s_referenceCodesHash.Add("Social Security Number".ToUpper(), "SY")
+        s_referenceCodesHash.Add("Store Number".ToUpper(), "ST")
+        s_referenceCodesHash.Add("Transaction Ref. No.".ToUpper(), "TN")
     End Sub
     ''' <summary>
     ''' These tables are declared after the methods that use them, but they are only touched
     ''' once the shared constructor has created and filled them. This class writes to them only
     ''' inside the initializers.
     ''' </summary>
-    Private Shared s_dacCodesHash As Hashtable
+    Private Shared s_referenceCodesHash As Hashtable
     Private Shared s_usStatesHash As Hashtable
     Private Shared s_countriesHash As Hashtable
     Private Shared s_canadaProvincesHash As Hashtable
@@ -743,16 +742,16 @@ Public Class UPSShippingService
         Dim ListOfAvailableReferenceCodes As String()
         ListOfAvailableReferenceCodes = New String() {}
 
-        If s_dacCodesHash.Values.Count = 0 Then
+        If s_referenceCodesHash.Values.Count = 0 Then
             'leave as empty array
         Else
             ' Count of the whole table equals the number of values, so the array holds one
             ' slot per entry, repeats included.
-            ReDim ListOfAvailableReferenceCodes(s_dacCodesHash.Count - 1)
+            ReDim ListOfAvailableReferenceCodes(s_referenceCodesHash.Count - 1)
             ' Codes and friendly names are sorted independently. Index i of this array does
             ' not pair with index i of the friendly-name list, so look pairs up through the
             ' table, not by position.
-            s_dacCodesHash.Values.CopyTo(ListOfAvailableReferenceCodes, 0)
+            s_referenceCodesHash.Values.CopyTo(ListOfAvailableReferenceCodes, 0)
             System.Array.Sort(ListOfAvailableReferenceCodes)
         End If
         'When no reference codes were defined, an empty array is returned
@@ -767,14 +766,14 @@ Public Class UPSShippingService
         Dim ListOfAvailableReferenceCodes As String()
         ListOfAvailableReferenceCodes = New String() {}
 
-        If s_dacCodesHash.Keys.Count = 0 Then
+        If s_referenceCodesHash.Keys.Count = 0 Then
             'leave as empty array
         Else
-            ReDim ListOfAvailableReferenceCodes(s_dacCodesHash.Count - 1)
+            ReDim ListOfAvailableReferenceCodes(s_referenceCodesHash.Count - 1)
             ' Names come back uppercase because they were uppercased on insert. They are
             ' sorted independently of the code list, so positions in the two arrays do not
             ' correspond.
-            s_dacCodesHash.Keys.CopyTo(ListOfAvailableReferenceCodes, 0)
+            s_referenceCodesHash.Keys.CopyTo(ListOfAvailableReferenceCodes, 0)
             System.Array.Sort(ListOfAvailableReferenceCodes)
         End If
         'When no reference codes were defined, an empty array is returned
@@ -786,7 +785,7 @@ Public Class UPSShippingService
         TrackingNumbers = New String() {}
         ' An empty array means no package tracking numbers are sent, only the shipment number.
         ' False selects the non-test path.
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, False, TrackingNumbers)
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, False, TrackingNumbers)
     End Function
 
     Public Function VoidRequest(ByVal ShipmentIdentificationNumber As String, ByVal TrackingNumbers() As String) As VoidResponse
@@ -795,7 +794,7 @@ Public Class UPSShippingService
         If IsNothing(TrackingNumbers) Then
             TrackingNumbers = New String() {}
         End If
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, False, TrackingNumbers)
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, False, TrackingNumbers)
     End Function
     ''' <summary>
     ''' Deprecated, will become removed in the future.
@@ -813,7 +812,7 @@ Public Class UPSShippingService
         ' Split always returns at least one element. A Nothing or "" input becomes {""}, not
         ' the empty array that the other overloads send. "A;B;" yields three entries, the last
         ' one "". Entries are not trimmed, so "A; B" sends " B" with its leading space.
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, False, TestTrackingNumbers.Split(";"c))
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, False, TestTrackingNumbers.Split(";"c))
     End Function
 
     Public Function VoidTestRequest(ByVal ShipmentIdentificationNumber As String, ByVal TrackingNumbers As String) As VoidResponse
@@ -824,7 +823,7 @@ Public Class UPSShippingService
         TestTrackingNumbers = TrackingNumbers
         ' Same splitting as VoidRequest. An empty or Nothing string still sends one "" entry,
         ' and spaces around ';' stay in the entries.
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, True, TestTrackingNumbers.Split(";"c))
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, True, TestTrackingNumbers.Split(";"c))
     End Function
     Public Function VoidTestRequest(ByVal ShipmentIdentificationNumber As String, ByVal TrackingNumbers() As String) As VoidResponse
         ' A Nothing array becomes empty, matching the single-argument test overload, unlike
@@ -832,12 +831,12 @@ Public Class UPSShippingService
         If IsNothing(TrackingNumbers) Then
             TrackingNumbers = New String() {}
         End If
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, True, TrackingNumbers)
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, True, TrackingNumbers)
     End Function
     Public Function VoidTestRequest(ByVal ShipmentIdentificationNumber As String) As VoidResponse
         Dim TrackingNumbers As String()
         TrackingNumbers = New String() {}
-        Return p_UPSTools.ProcessVoid(ShipmentIdentificationNumber, p_XmlSettings, p_Key, True, TrackingNumbers)
+        Return p_ShipmentProcessor.ProcessVoid(ShipmentIdentificationNumber, p_Credentials, p_Key, True, TrackingNumbers)
     End Function
 
     ''' <summary>
@@ -884,46 +883,46 @@ Public Class UPSShippingService
         ' differ from the shipment number passed first.
         Select Case TestVoidRequest
             Case TestVoidRequests.PreDefinedVoidRequest1
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E0390817264", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E0390817264", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest2
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E0193075279", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E0193075279", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest3
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E0392508488", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E0392508488", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest4
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E1290420899", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E1290420899", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest5
                 TrackingNumbers = New String() {"1Z12345E1234567890"}
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E1234567890", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E1234567890", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest6
                 TrackingNumbers = New String() {"1Z12345E0193072168"}
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E2318693258", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E2318693258", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest7
                 TrackingNumbers = New String() {"1Z12345E8635481269", "1Z12345E1593518308"}
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E1234567890", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E1234567890", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest8
                 TrackingNumbers = New String() {"1Z12345E0390819985", "1Z12345E0193078536"}
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E2318693258", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E2318693258", p_Credentials, p_Key, True, TrackingNumbers)
             Case TestVoidRequests.PreDefinedVoidRequest9
                 TrackingNumbers = New String() {"1Z12345E0392508253"}
-                VoidResp = p_UPSTools.ProcessVoid("1Z12345E1234567890", p_XmlSettings, p_Key, True, TrackingNumbers)
+                VoidResp = p_ShipmentProcessor.ProcessVoid("1Z12345E1234567890", p_Credentials, p_Key, True, TrackingNumbers)
         End Select
         ' A TestVoidRequests value outside 0 to 8, which is possible through a cast, matches
         ' no Case. In that case Nothing is returned rather than a VoidResponse.
         Return VoidResp
     End Function
     Public Function ShipConfirmRequest(ByVal ShippingTransaction As ShippingTransaction) As ShipConfirmResponse
-        Return p_UPSTools.ProcessShipConfirm(ShippingTransaction, p_XmlSettings, p_Key, False)
+        Return p_ShipmentProcessor.ProcessShipConfirm(ShippingTransaction, p_Credentials, p_Key, False)
     End Function
     Public Function ShipConfirmTestRequest(ByVal ShippingTransaction As ShippingTransaction) As ShipConfirmResponse
-        Return p_UPSTools.ProcessShipConfirm(ShippingTransaction, p_XmlSettings, p_Key, True)
+        Return p_ShipmentProcessor.ProcessShipConfirm(ShippingTransaction, p_Credentials, p_Key, True)
     End Function
     Public Function ShipAcceptRequest(ByVal ShipConfirmRecord As ShipConfirmResponse) As ShipmentResponse
         ' No check of ShipConfirmRecord.TransactionSuccessful is made here. ShipRequest makes
         ' that check itself before calling accept.
-        Return p_UPSTools.ProcessShipAccept(p_XmlSettings, ShipConfirmRecord, p_Key, False)
+        Return p_ShipmentProcessor.ProcessShipAccept(p_Credentials, ShipConfirmRecord, p_Key, False)
     End Function
     Public Function ShipAcceptTestRequest(ByVal ShipConfirmRecord As ShipConfirmResponse) As ShipmentResponse
-        Return p_UPSTools.ProcessShipAccept(p_XmlSettings, ShipConfirmRecord, p_Key, True)
+        Return p_ShipmentProcessor.ProcessShipAccept(p_Credentials, ShipConfirmRecord, p_Key, True)
     End Function
     ''' <summary>
     ''' Performs both ship confirm and ship accept request
@@ -937,10 +936,10 @@ Public Class UPSShippingService
         Dim ShipConfirmResponse As ShipConfirmResponse
         ' Confirm and accept both pass False, so both steps of one shipment go through the
         ' same non-test path.
-        ShipConfirmResponse = p_UPSTools.ProcessShipConfirm(ShippingTransaction, p_XmlSettings, p_Key, False)
+        ShipConfirmResponse = p_ShipmentProcessor.ProcessShipConfirm(ShippingTransaction, p_Credentials, p_Key, False)
         If ShipConfirmResponse.TransactionSuccessful Then
             Dim ShipAcceptResponse As ShipmentResponse
-            ShipAcceptResponse = p_UPSTools.ProcessShipAccept(p_XmlSettings, ShipConfirmResponse, p_Key, False)
+            ShipAcceptResponse = p_ShipmentProcessor.ProcessShipAccept(p_Credentials, ShipConfirmResponse, p_Key, False)
             ' The accept response keeps its own response XML, but its request XML is replaced
             ' with the confirm request. A caller reading RequestXMLDoc therefore sees the
             ' confirm request, never the accept request.
@@ -972,10 +971,10 @@ Public Class UPSShippingService
         Dim ShipConfirmResponse As ShipConfirmResponse
         ' Both steps pass True, so confirm and accept of one shipment stay on the test path
         ' together.
-        ShipConfirmResponse = p_UPSTools.ProcessShipConfirm(ShippingTransaction, p_XmlSettings, p_Key, True)
+        ShipConfirmResponse = p_ShipmentProcessor.ProcessShipConfirm(ShippingTransaction, p_Credentials, p_Key, True)
         If ShipConfirmResponse.TransactionSuccessful Then
             Dim ShipAcceptResponse As ShipmentResponse
-            ShipAcceptResponse = p_UPSTools.ProcessShipAccept(p_XmlSettings, ShipConfirmResponse, p_Key, True)
+            ShipAcceptResponse = p_ShipmentProcessor.ProcessShipAccept(p_Credentials, ShipConfirmResponse, p_Key, True)
             ' As in ShipRequest, RequestXMLDoc on the returned object is the confirm request,
             ' while ResponseXMLDoc is the accept response.
             ShipAcceptResponse._requestXmlDoc = ShipConfirmResponse.RequestXMLDoc
@@ -1024,26 +1023,26 @@ Public Class UPSShippingService
     ''' </summary>
     Public Property UPSPassword() As String
         Get
-            Return p_XmlSettings.UPSPassword
+            Return p_Credentials.UPSPassword
         End Get
         Set(ByVal Value As String)
-            p_XmlSettings.UPSPassword = Value
+            p_Credentials.UPSPassword = Value
         End Set
     End Property
     Public Property UPSUserID() As String
         Get
-            Return p_XmlSettings.UPSUserID
+            Return p_Credentials.UPSUserID
         End Get
         Set(ByVal Value As String)
-            p_XmlSettings.UPSUserID = Value
+            p_Credentials.UPSUserID = Value
         End Set
     End Property
     Public Property UPSAccessLicenseNumber() As String
         Get
-            Return p_XmlSettings.UPSAccessLicenseNumber
+            Return p_Credentials.UPSAccessLicenseNumber
         End Get
         Set(ByVal Value As String)
-            p_XmlSettings.UPSAccessLicenseNumber = Value
+            p_Credentials.UPSAccessLicenseNumber = Value
         End Set
     End Property
     Public ReadOnly Property Version() As String
@@ -1083,7 +1082,7 @@ Public Class UPSShippingService
     ''' <remarks>A printer value can be assigned using the AssignPrinter call</remarks>
     Public ReadOnly Property IsAssignedPrinterValid() As Boolean
         Get
-            Return p_PDFDocumentProducer.IsAssignedPrinterValid
+            Return p_LabelPrinter.IsAssignedPrinterValid
         End Get
     End Property
 #End Region
@@ -1100,7 +1099,7 @@ Public Class UPSShippingService
     Public Function PrintInternationalShippingNotice(ByVal ShipmentResponse As ShipmentResponse, ByRef ErrorMessage As String) As Boolean
         ' The licence checker is passed to every print call along with the shipment data.
         ' Failure details come back through ErrorMessage, not an exception from this method.
-        Return p_PDFDocumentProducer.PrintInternationalNotice(ShipmentResponse, ErrorMessage, p_Key)
+        Return p_LabelPrinter.PrintInternationalNotice(ShipmentResponse, ErrorMessage, p_Key)
     End Function
     ''' <summary>
     ''' Prints the High Value Report
@@ -1110,7 +1109,7 @@ Public Class UPSShippingService
     ''' <returns>True for Success, False for Failure (information about success or failure stored in ErrorMessage)</returns>
     ''' <remarks></remarks>
     Public Function PrintHighValueReport(ByVal ShipmentResponse As ShipmentResponse, ByRef ErrorMessage As String) As Boolean
-        Return p_PDFDocumentProducer.PrintHighValueReport(ShipmentResponse, ErrorMessage, p_Key)
+        Return p_LabelPrinter.PrintHighValueReport(ShipmentResponse, ErrorMessage, p_Key)
     End Function
 
     ''' <summary>
@@ -1121,7 +1120,7 @@ Public Class UPSShippingService
     ''' <returns>True for Success, False for Failure (information about success or failure stored in ErrorMessage)</returns>
     ''' <remarks></remarks>
     Public Function PrintLabel(ByVal PackageResult As PackageResult, ByRef ErrorMessage As String) As Boolean
-        Return p_PDFDocumentProducer.PrintLabel(PackageResult, ErrorMessage, p_Key)
+        Return p_LabelPrinter.PrintLabel(PackageResult, ErrorMessage, p_Key)
     End Function
     ''' <summary>
     ''' Prints labels for an array of package result objects
@@ -1131,14 +1130,14 @@ Public Class UPSShippingService
     ''' <returns>True for Success, False for Failure (information about success or failure stored in ErrorMessage)</returns>
     ''' <remarks></remarks>
     Public Function PrintLabels(ByVal PackageResults() As PackageResult, ByRef ErrorMessage As String) As Boolean
-        Return p_PDFDocumentProducer.PrintLabels(PackageResults, ErrorMessage, p_Key)
+        Return p_LabelPrinter.PrintLabels(PackageResults, ErrorMessage, p_Key)
     End Function
 
 
     Public Function PrintLabels(ByVal ShipmentResponse As ShipmentResponse, ByRef ErrorMessage As String) As Boolean
         ' This overload prints from a whole ShipmentResponse, while the array overload prints
         ' the given package results only.
-        Return p_PDFDocumentProducer.PrintShipment(ShipmentResponse, ErrorMessage, p_Key)
+        Return p_LabelPrinter.PrintShipment(ShipmentResponse, ErrorMessage, p_Key)
     End Function
 
 #End Region
@@ -1148,7 +1147,7 @@ Public Class UPSShippingService
     ''' <returns>Returns array of strings representing the currently installed printers.</returns>
     ''' <remarks></remarks>
     Public Function GetListOfAvailablePrinters() As String()
-        Return p_PDFDocumentProducer.GetInstalledPrinters()
+        Return p_LabelPrinter.GetInstalledPrinters()
     End Function
     ''' <summary>
     ''' Sets the assigned printer value to the empty string
@@ -1157,7 +1156,7 @@ Public Class UPSShippingService
     Public Sub UnAssignPrinter()
         ' Clearing the printer does not recalculate the machine hash, unlike AssignPrinter.
         ' IsPrinterAssigned reports False afterwards.
-        p_PDFDocumentProducer.AssignedPrinter = ""
+        p_LabelPrinter.AssignedPrinter = ""
     End Sub
     ''' <summary>
     ''' Assigns a string the class can later use to use a particular printer for Shipping Label printing
@@ -1169,7 +1168,7 @@ Public Class UPSShippingService
         ' The name itself is not checked here; IsAssignedPrinterValid compares it to the
         ' installed printers later.
         p_Key.ReCalculateMachineHash()
-        p_PDFDocumentProducer.AssignedPrinter = PrinterNameToAssign
+        p_LabelPrinter.AssignedPrinter = PrinterNameToAssign
     End Sub
     ''' <summary>
     ''' Tests if assigned printer value is empty string
@@ -1179,12 +1178,12 @@ Public Class UPSShippingService
     ''' <remarks></remarks>
     Public ReadOnly Property IsPrinterAssigned() As Boolean
         Get
-            Return p_PDFDocumentProducer.IsPrinterAssigned
+            Return p_LabelPrinter.IsPrinterAssigned
         End Get
     End Property
     Public ReadOnly Property GetAssignedPrinterName() As String
         Get
-            Return p_PDFDocumentProducer.GetAssignedPrinterName
+            Return p_LabelPrinter.GetAssignedPrinterName
         End Get
     End Property
 
@@ -1240,5 +1239,5 @@ Public Class UPSShippingService
         End Set
     End Property
 
-    Private p_PDFDocumentProducer As LabelPrinter
+    Private p_LabelPrinter As LabelPrinter
 End Class

@@ -1905,9 +1905,9 @@ Friend Class UpsShipmentProcessor
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3)
-            ' The origin country code goes through UpsShippingHelpers.ResolveStateAlias instead of
+            ' The origin country code goes through UpsShippingHelpers.ResolveCountryAlias instead of
             ' being escaped, and the result replaces the caller's value.
-            _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required = UpsShippingHelpers.ResolveStateAlias(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required)
+            _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required = UpsShippingHelpers.ResolveCountryAlias(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber)
         End If
 
@@ -1917,7 +1917,7 @@ Friend Class UpsShipmentProcessor
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3)
-            _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode = UpsShippingHelpers.ResolveStateAlias(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode)
+            _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode = UpsShippingHelpers.ResolveCountryAlias(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode)
             ShippingUtilities.EscapeXmlEntities(_ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.TaxIdentificationNumber)
             _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required._address.SanitizeXmlFields()
         End If

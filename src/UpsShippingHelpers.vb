@@ -11,10 +11,10 @@ Module UpsShippingHelpers
     ''' stored in that form. The tables start as Nothing and must be assigned before any lookup
     ''' runs.
     ''' </summary>
-    Friend CityAliases As Hashtable
-    Friend StateAliases As Hashtable
+    Friend USStateAliases As Hashtable
     Friend CountryAliases As Hashtable
-    Friend ZipAliases As Hashtable
+    Friend ReferenceCodeAliases As Hashtable
+    Friend CanadaProvinceAliases As Hashtable
 
 #End Region
 
@@ -313,7 +313,7 @@ Module UpsShippingHelpers
     ''' key, or one mapped to an empty value, returns the normalized input, so " ab " becomes "AB"
     ''' when no alias exists.
     ''' </summary>
-    Friend Function ResolveZipAlias(ByVal value As String) As String
+    Friend Function ResolveCanadaProvinceAlias(ByVal value As String) As String
 
         If IsNothing(value) Then
             Return ""
@@ -326,7 +326,7 @@ Module UpsShippingHelpers
 
         ' A missing key yields Nothing, and in Visual Basic Nothing = "" is True, so missing and
         ' empty aliases take the same path.
-        result = CStr(ZipAliases(value))
+        result = CStr(CanadaProvinceAliases(value))
 
         If result = "" Then
             Return value
@@ -337,7 +337,31 @@ Module UpsShippingHelpers
     End Function
 
     ''' <summary>
-    ''' Same rules as ResolveZipAlias, applied to CountryAliases.
+    ''' Same rules as ResolveCanadaProvinceAlias, applied to ReferenceCodeAliases.
+    ''' </summary>
+    Friend Function ResolveReferenceCodeAlias(ByVal value As String) As String
+
+        If IsNothing(value) Then
+            Return ""
+        End If
+
+        value = value.Trim()
+        value = value.ToUpper()
+
+        Dim result As String
+
+        result = CStr(ReferenceCodeAliases(value))
+
+        If result = "" Then
+            Return value
+        End If
+
+        Return result
+
+    End Function
+
+    ''' <summary>
+    ''' Same rules as ResolveCanadaProvinceAlias, applied to CountryAliases.
     ''' </summary>
     Friend Function ResolveCountryAlias(ByVal value As String) As String
 
@@ -361,9 +385,9 @@ Module UpsShippingHelpers
     End Function
 
     ''' <summary>
-    ''' Same rules as ResolveZipAlias, applied to StateAliases.
+    ''' Same rules as ResolveCanadaProvinceAlias, applied to USStateAliases.
     ''' </summary>
-    Friend Function ResolveStateAlias(ByVal value As String) As String
+    Friend Function ResolveUSStateAlias(ByVal value As String) As String
 
         If IsNothing(value) Then
             Return ""
@@ -374,31 +398,7 @@ Module UpsShippingHelpers
 
         Dim result As String
 
-        result = CStr(StateAliases(value))
-
-        If result = "" Then
-            Return value
-        End If
-
-        Return result
-
-    End Function
-
-    ''' <summary>
-    ''' Same rules as ResolveZipAlias, applied to CityAliases.
-    ''' </summary>
-    Friend Function ResolveCityAlias(ByVal value As String) As String
-
-        If IsNothing(value) Then
-            Return ""
-        End If
-
-        value = value.Trim()
-        value = value.ToUpper()
-
-        Dim result As String
-
-        result = CStr(CityAliases(value))
+        result = CStr(USStateAliases(value))
 
         If result = "" Then
             Return value

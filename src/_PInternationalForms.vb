@@ -383,7 +383,7 @@ Public Class _PInvoiceCommodityContentContainer
             Return _ProductOriginCountryCode
         End Get
         Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _ProductOriginCountryCode = UpsShippingHelpers.ResolveStateAlias(Value)
+            If Not IsNothing(Value) Then _ProductOriginCountryCode = UpsShippingHelpers.ResolveCountryAlias(Value)
         End Set
     End Property
 End Class
@@ -501,7 +501,7 @@ Public Class _PNaftaCOCommodityContentContainer
             Return _ProductOriginCountryCode
         End Get
         Set(ByVal Value As String)
-            If Not IsNothing(Value) Then _ProductOriginCountryCode = UpsShippingHelpers.ResolveStateAlias(Value)
+            If Not IsNothing(Value) Then _ProductOriginCountryCode = UpsShippingHelpers.ResolveCountryAlias(Value)
         End Set
     End Property
     Public Property JointProductionIndicator() As Boolean

@@ -14,8 +14,8 @@ Public Class _PReferenceNumberRecord
         End Get
         Set(ByVal Value As String)
             ' Unlike ReferenceNumberValue there is no Nothing check here; whatever
-            ' ResolveCountryAlias returns for the input is stored.
-            _referenceNumberCode = UpsShippingHelpers.ResolveCountryAlias(Value)
+            ' ResolveReferenceCodeAlias returns for the input is stored.
+            _referenceNumberCode = UpsShippingHelpers.ResolveReferenceCodeAlias(Value)
         End Set
     End Property
     Public Property ReferenceNumberValue() As String

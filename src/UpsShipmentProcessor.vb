@@ -31,103 +31,103 @@ Friend Class UpsShipmentProcessor
 
     'UPS REQUEST STRINGS
     'SHIP ACCEPT
-    Private Sub BuildAccessRequestServiceXMLForShipment(_AccessRequestServiceSettings As UPSLicenseCredentials, beb As ResponseBase, scr As ShipConfirmResponse)
+    Private Sub BuildAccessRequestServiceXMLForShipment(_AccessRequestServiceSettings As UPSLicenseCredentials, _BuildXMLContainer As ResponseBase, _ShipConfirmResponse As ShipConfirmResponse)
         ' The accept request reuses the same two-document layout as the confirm request. Only the
         ' digest from the confirm reply identifies the shipment.
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        beb.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        beb.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        beb.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        beb.LogBuilder.Append("</AccessRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
 
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<ShipmentAcceptRequest>")
-        beb.LogBuilder.Append("<Request>")
-        beb.LogBuilder.Append("<TransactionReference>")
-        beb.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        beb.LogBuilder.Append("</TransactionReference>")
-        beb.LogBuilder.Append("<RequestAction>ShipAccept</RequestAction>")
-        beb.LogBuilder.Append("<RequestOption>01</RequestOption>")
-        beb.LogBuilder.Append("</Request>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<ShipmentAcceptRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<Request>")
+        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<RequestAction>ShipAccept</RequestAction>")
+        _BuildXMLContainer.LogBuilder.Append("<RequestOption>01</RequestOption>")
+        _BuildXMLContainer.LogBuilder.Append("</Request>")
         ' _responseNotes is filled from ShipmentDigest by BuildConfirmResponseObject. A
         ' ShipConfirmResponse built any other way carries no digest.
-        beb.LogBuilder.Append("<ShipmentDigest>" & scr._responseNotes & "</ShipmentDigest>")
-        beb.LogBuilder.Append("</ShipmentAcceptRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<ShipmentDigest>" & _ShipConfirmResponse._responseNotes & "</ShipmentDigest>")
+        _BuildXMLContainer.LogBuilder.Append("</ShipmentAcceptRequest>")
 
     End Sub
 
-    Private Sub BuildAccessRequestServiceXMLForVoid(_AccessRequestServiceSettings As UPSLicenseCredentials, _VoidShipmentIdentificationNumber As String, beb As ResponseBase, _VirtualLadingTrackingNumbers As String())
+    Private Sub BuildAccessRequestServiceXMLForVoid(_AccessRequestServiceSettings As UPSLicenseCredentials, _VoidShipmentIdentificationNumber As String, _BuildXMLContainer As ResponseBase, _VirtualLadingTrackingNumbers As String())
 
         ' Same credential block as the other requests, followed by the void document.
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        beb.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        beb.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        beb.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        beb.LogBuilder.Append("</AccessRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
 
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<VoidShipmentRequest>")
-        beb.LogBuilder.Append("<Request>")
-        beb.LogBuilder.Append("<TransactionReference>")
-        beb.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        beb.LogBuilder.Append("</TransactionReference>")
-        beb.LogBuilder.Append("<RequestAction>1</RequestAction>")
-        beb.LogBuilder.Append("<RequestOption></RequestOption>")
-        beb.LogBuilder.Append("</Request>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<VoidShipmentRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<Request>")
+        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<RequestAction>1</RequestAction>")
+        _BuildXMLContainer.LogBuilder.Append("<RequestOption></RequestOption>")
+        _BuildXMLContainer.LogBuilder.Append("</Request>")
 
-        beb.LogBuilder.Append("<ExpandedVoidShipment>")
+        _BuildXMLContainer.LogBuilder.Append("<ExpandedVoidShipment>")
 
         ' The identification number was cleaned by ValidateString in ProcessVoid: upper-cased,
         ' spaces removed, escaped.
-        beb.LogBuilder.Append("<ShipmentIdentificationNumber>" & _VoidShipmentIdentificationNumber & "</ShipmentIdentificationNumber>")
+        _BuildXMLContainer.LogBuilder.Append("<ShipmentIdentificationNumber>" & _VoidShipmentIdentificationNumber & "</ShipmentIdentificationNumber>")
 
         ' ProcessVoid has already turned a Nothing array into an empty one, so Length is safe
         ' here. An empty array sends only the shipment number.
         If _VirtualLadingTrackingNumbers.Length <> 0 Then
             For i As Integer = 0 To _VirtualLadingTrackingNumbers.Length - 1
-                beb.LogBuilder.Append("<TrackingNumber>" & _VirtualLadingTrackingNumbers(i) & "</TrackingNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<TrackingNumber>" & _VirtualLadingTrackingNumbers(i) & "</TrackingNumber>")
             Next
 
         End If
 
-        beb.LogBuilder.Append("</ExpandedVoidShipment>")
+        _BuildXMLContainer.LogBuilder.Append("</ExpandedVoidShipment>")
 
-        beb.LogBuilder.Append("</VoidShipmentRequest>")
+        _BuildXMLContainer.LogBuilder.Append("</VoidShipmentRequest>")
 
 
     End Sub
 
-    Private Sub PopulateInternationalForms(_ShippingTransaction As ShippingTransaction, beb As ResponseBase)
+    Private Sub PopulateInternationalForms(_ShippingTransaction As ShippingTransaction, _BuildXMLContainer As ResponseBase)
 
 
         ' The outer condition matches the four flags tested inside, so InternationalForms is never
         ' written empty.
         If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True OrElse _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True OrElse _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True OrElse _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
-            beb.LogBuilder.Append("<InternationalForms>")
+            _BuildXMLContainer.LogBuilder.Append("<InternationalForms>")
 
 
             ' The FormType codes are written in the order CO, invoice, NAFTA CO, SED, while the
             ' Product blocks below come in the order invoice, NAFTA CO, CO, SED. Each Product
             ' block repeats its own code, so a change to a code has to be made in both places.
             If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True Then
-                beb.LogBuilder.Append("<FormType>03</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>03</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
-                beb.LogBuilder.Append("<FormType>01</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>01</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
-                beb.LogBuilder.Append("<FormType>04</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>04</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
-                beb.LogBuilder.Append("<FormType>02</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>02</FormType>")
 
                 'optional sed filing options code
-                beb.LogBuilder.Append("<SEDFilingOption>" & _ShippingTransaction.InternationalForms.SEDForm.GetFilingOptionCode() & "</SEDFilingOption>")
+                _BuildXMLContainer.LogBuilder.Append("<SEDFilingOption>" & _ShippingTransaction.InternationalForms.SEDForm.GetFilingOptionCode() & "</SEDFilingOption>")
 
             End If
             'contacts required if sed form is chosen ,optional if nafta co is chosen else not required
@@ -135,7 +135,7 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True OrElse _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
                 ' Contacts is opened and closed under the same condition, SED or NAFTA CO. Every
                 ' child written inside must sit under one of those two flags.
-                beb.LogBuilder.Append("<Contacts>")
+                _BuildXMLContainer.LogBuilder.Append("<Contacts>")
                 If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
 
 
@@ -145,89 +145,89 @@ Friend Class UpsShipmentProcessor
                     If _ShippingTransaction.InternationalForms.SEDForm.ForwardingAgentInformation.ForwardingAgentFlag = True Then
                         With _ShippingTransaction.InternationalForms.SEDForm.ForwardingAgentInformation
                             'FORWARDING AGENT
-                            beb.LogBuilder.Append("<ForwardAgent>")
-                            beb.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                            beb.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIdentificationNumber_Required & "</TaxIdentificationNumber>")
-                            beb.LogBuilder.Append("<Address>")
-                            beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                            If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                            If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                            beb.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                            If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                            If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                            beb.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                            beb.LogBuilder.Append("</Address>")
+                            _BuildXMLContainer.LogBuilder.Append("<ForwardAgent>")
+                            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                            _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIdentificationNumber_Required & "</TaxIdentificationNumber>")
+                            _BuildXMLContainer.LogBuilder.Append("<Address>")
+                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
+                            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                            _BuildXMLContainer.LogBuilder.Append("</Address>")
                             'LOOP IN VALIDATOR FOR SEL NUMBER AND CAPTURE SEL NUMBER
                             'NOT SENT TO UPS YET THERE IS NO XML TAG.
-                            beb.LogBuilder.Append("</ForwardAgent>")
+                            _BuildXMLContainer.LogBuilder.Append("</ForwardAgent>")
                         End With
                     End If
                     ' Written for every SED form. Company, street, city and country were checked
                     ' to be non-empty before the request was built.
                     With _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required
                         'ULTIMATE CONSIGNEE
-                        beb.LogBuilder.Append("<UltimateConsignee>")
-                        beb.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                        beb.LogBuilder.Append("<Address>")
-                        beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                        If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                        If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                        beb.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                        If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                        If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                        beb.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                        beb.LogBuilder.Append("</Address>")
-                        beb.LogBuilder.Append("</UltimateConsignee>")
+                        _BuildXMLContainer.LogBuilder.Append("<UltimateConsignee>")
+                        _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                        _BuildXMLContainer.LogBuilder.Append("<Address>")
+                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                        If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                        If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                        _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
+                        If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                        If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                        _BuildXMLContainer.LogBuilder.Append("</Address>")
+                        _BuildXMLContainer.LogBuilder.Append("</UltimateConsignee>")
                     End With
 
                     If _ShippingTransaction.InternationalForms.SEDForm.IntermediateConsigneeInformation.IntermediateConsigneeFlag = True Then
 
                         With _ShippingTransaction.InternationalForms.SEDForm.IntermediateConsigneeInformation
                             'INTERMEDIATE UOG-EE-5LL5Z
-                            beb.LogBuilder.Append("<IntermediateConsignee>")
-                            beb.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                            beb.LogBuilder.Append("<Address>")
-                            beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                            If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                            If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                            beb.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                            If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                            If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                            beb.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                            beb.LogBuilder.Append("</Address>")
-                            beb.LogBuilder.Append("</IntermediateConsignee>")
+                            _BuildXMLContainer.LogBuilder.Append("<IntermediateConsignee>")
+                            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                            _BuildXMLContainer.LogBuilder.Append("<Address>")
+                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
+                            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                            _BuildXMLContainer.LogBuilder.Append("</Address>")
+                            _BuildXMLContainer.LogBuilder.Append("</IntermediateConsignee>")
                         End With
                     End If
                 End If
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                     'PRODUCER UNW-IP-6756C
-                    beb.LogBuilder.Append("<Producer>")
+                    _BuildXMLContainer.LogBuilder.Append("<Producer>")
 
                     Dim _PData As _PProducerData = _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required
                     'OPTIONAL
                     If _PData.ProducerOption_Required <> _PProducerData.ProducerOptions.NONE Then
-                        beb.LogBuilder.Append("<Option>" & _PData.TranslateProducerOption & "</Option>")
+                        _BuildXMLContainer.LogBuilder.Append("<Option>" & _PData.TranslateProducerOption & "</Option>")
                     End If
                     If _PData.ProducerOption_Required = _PProducerData.ProducerOptions.NONE Then
-                        beb.LogBuilder.Append("<CompanyName>" & _PData.CompanyOrName & "</CompanyName>")
-                        beb.LogBuilder.Append("<Address>")
-                        beb.LogBuilder.Append("<AddressLine1>" & _PData.StreetAddress & "</AddressLine1>")
-                        If _PData.RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & _PData.RoomFloorOrSuite & "</AddressLine2>")
-                        If _PData.Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & _PData.Department & "</AddressLine3>")
-                        beb.LogBuilder.Append("<City>" & _PData.City & "</City>")
-                        If _PData.StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & _PData.StateProvinceCode & "</StateProvinceCode>")
-                        If _PData.PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & _PData.PostalCode & "</PostalCode>")
-                        beb.LogBuilder.Append("<CountryCode>" & _PData.CountryCode & "</CountryCode>")
-                        beb.LogBuilder.Append("</Address>")
+                        _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & _PData.CompanyOrName & "</CompanyName>")
+                        _BuildXMLContainer.LogBuilder.Append("<Address>")
+                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _PData.StreetAddress & "</AddressLine1>")
+                        If _PData.RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _PData.RoomFloorOrSuite & "</AddressLine2>")
+                        If _PData.Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _PData.Department & "</AddressLine3>")
+                        _BuildXMLContainer.LogBuilder.Append("<City>" & _PData.City & "</City>")
+                        If _PData.StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _PData.StateProvinceCode & "</StateProvinceCode>")
+                        If _PData.PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _PData.PostalCode & "</PostalCode>")
+                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _PData.CountryCode & "</CountryCode>")
+                        _BuildXMLContainer.LogBuilder.Append("</Address>")
 
-                        If _PData.TaxIdentificationNumber <> "" Then beb.LogBuilder.Append("<TaxIdentificationNumber>" & _PData.TaxIdentificationNumber & "</TaxIdentificationNumber>")
+                        If _PData.TaxIdentificationNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & _PData.TaxIdentificationNumber & "</TaxIdentificationNumber>")
                     End If
 
-                    beb.LogBuilder.Append("</Producer>")
+                    _BuildXMLContainer.LogBuilder.Append("</Producer>")
 
                 End If
-                beb.LogBuilder.Append("</Contacts>")
+                _BuildXMLContainer.LogBuilder.Append("</Contacts>")
             End If
 
             'PRODUCT FOR SHIPMENT UNW-IP-94E56
@@ -235,68 +235,68 @@ Friend Class UpsShipmentProcessor
             'INVOICE PRODUCT UNW-E-FEB23
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
 
-                beb.LogBuilder.Append("<Product>")
-                beb.LogBuilder.Append("<FormType>01</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<Product>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>01</FormType>")
                 ' The first description is required and was checked non-empty. The second and
                 ' third are sent only when filled in, as further Description elements.
-                beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
 
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 & "</Description>")
 
 
-                beb.LogBuilder.Append("<Unit>")
-                beb.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantity_Required & "</Number>")
-                beb.LogBuilder.Append("<UnitOfMeasurement>")
-                beb.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.TranslateProductQuantityUnitOfMeasure & "</Code>")
+                _BuildXMLContainer.LogBuilder.Append("<Unit>")
+                _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantity_Required & "</Number>")
+                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.TranslateProductQuantityUnitOfMeasure & "</Code>")
                 ' A free text unit description is sent only for OTH. For every other unit, the
                 ' translated code alone goes out.
                 If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasure_Required = _PInvoiceCommodityContentContainer.ProductQuantityUnitOfMeasures.OTH Then
-                    beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasureDescription & "</Description>")
+                    _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasureDescription & "</Description>")
                 End If
-                beb.LogBuilder.Append("</UnitOfMeasurement>")
-                beb.LogBuilder.Append("<Value>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductMonetaryValue_Required & "</Value>")
-                beb.LogBuilder.Append("</Unit>")
+                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductMonetaryValue_Required & "</Value>")
+                _BuildXMLContainer.LogBuilder.Append("</Unit>")
 
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode <> "" Then beb.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode & "</CommodityCode>")
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber <> "" Then beb.LogBuilder.Append("<PartNumber>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber & "</PartNumber>")
-                beb.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required & "</OriginCountryCode>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode & "</CommodityCode>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PartNumber>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber & "</PartNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required & "</OriginCountryCode>")
 
-                beb.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.LogBuilder.Append("</Product>")
 
             End If
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                 'NAFTA PRODUCT FOR RETURN SHIPMENT UNW-IP-2531A
-                beb.LogBuilder.Append("<Product>")
-                beb.LogBuilder.Append("<FormType>04</FormType>")
-                beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 & "</Description>")
-                beb.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.CommodityCode_Required & "</CommodityCode>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode <> "" Then beb.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode & "</OriginCountryCode>")
+                _BuildXMLContainer.LogBuilder.Append("<Product>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>04</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                _BuildXMLContainer.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.CommodityCode_Required & "</CommodityCode>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode & "</OriginCountryCode>")
 
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.JointProductionIndicator = True Then
                     ' Empty element: its presence alone carries the meaning, so it is written only
                     ' when the flag is True.
-                    beb.LogBuilder.Append("<JointProductionIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<JointProductionIndicator/>")
                 End If
                 'JointProductionIndicator
-                beb.LogBuilder.Append("<NetCostCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostCode_Required.ToString & "</NetCostCode>")
+                _BuildXMLContainer.LogBuilder.Append("<NetCostCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostCode_Required.ToString & "</NetCostCode>")
                 ' ValidateInternationalForms requires begin and end dates together, so testing the
                 ' begin date alone decides whether both are written.
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeBeginBeenEntered = True Then
-                    beb.LogBuilder.Append("<NetCostDateRange>")
-                    beb.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeBegin) & "</BeginDate>")
-                    beb.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeEnd) & "</EndDate>")
-                    beb.LogBuilder.Append("</NetCostDateRange>")
+                    _BuildXMLContainer.LogBuilder.Append("<NetCostDateRange>")
+                    _BuildXMLContainer.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeBegin) & "</BeginDate>")
+                    _BuildXMLContainer.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeEnd) & "</EndDate>")
+                    _BuildXMLContainer.LogBuilder.Append("</NetCostDateRange>")
                 End If
-                beb.LogBuilder.Append("<PreferenceCriteria>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductPreferenceCriteria_Required.ToString & "</PreferenceCriteria>")
+                _BuildXMLContainer.LogBuilder.Append("<PreferenceCriteria>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductPreferenceCriteria_Required.ToString & "</PreferenceCriteria>")
                 'TR-32010
-                beb.LogBuilder.Append("<ProducerInfo>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.TranslateProducerInfo & "</ProducerInfo>")
-                beb.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.LogBuilder.Append("<ProducerInfo>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.TranslateProducerInfo & "</ProducerInfo>")
+                _BuildXMLContainer.LogBuilder.Append("</Product>")
 
 
             End If
@@ -305,23 +305,23 @@ Friend Class UpsShipmentProcessor
             'COMMODITY CONTENTS FOR SHIPMENT CO
             If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True Then
 
-                beb.LogBuilder.Append("<Product>")
-                beb.LogBuilder.Append("<FormType>03</FormType>")
-                beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                _BuildXMLContainer.LogBuilder.Append("<Product>")
+                _BuildXMLContainer.LogBuilder.Append("<FormType>03</FormType>")
+                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
 
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 & "</Description>")
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers <> "" Then beb.LogBuilder.Append("<MarksAndNumbers>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers & "</MarksAndNumbers>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers <> "" Then _BuildXMLContainer.LogBuilder.Append("<MarksAndNumbers>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers & "</MarksAndNumbers>")
 
-                beb.LogBuilder.Append("<NumberOfPackagesPerCommodity>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.NumberOfPackages_Required & "</NumberOfPackagesPerCommodity>")
-                beb.LogBuilder.Append("<ProductWeight>")
-                beb.LogBuilder.Append("<UnitOfMeasurement>")
-                beb.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
-                beb.LogBuilder.Append("</UnitOfMeasurement>")
-                beb.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
-                beb.LogBuilder.Append("</ProductWeight>")
+                _BuildXMLContainer.LogBuilder.Append("<NumberOfPackagesPerCommodity>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.NumberOfPackages_Required & "</NumberOfPackagesPerCommodity>")
+                _BuildXMLContainer.LogBuilder.Append("<ProductWeight>")
+                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
+                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
+                _BuildXMLContainer.LogBuilder.Append("</ProductWeight>")
 
-                beb.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.LogBuilder.Append("</Product>")
 
 
             End If
@@ -330,44 +330,44 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
 
                 With _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required
-                    beb.LogBuilder.Append("<Product>")
-                    beb.LogBuilder.Append("<FormType>02</FormType>")
+                    _BuildXMLContainer.LogBuilder.Append("<Product>")
+                    _BuildXMLContainer.LogBuilder.Append("<FormType>02</FormType>")
                     'DESCRIPTION
-                    beb.LogBuilder.Append("<Description>" & .DescriptionField1_Required & "</Description>")
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 <> "" Then beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                    _BuildXMLContainer.LogBuilder.Append("<Description>" & .DescriptionField1_Required & "</Description>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 & "</Description>")
 
                     'WEIGHT
-                    beb.LogBuilder.Append("<ProductWeight>")
-                    beb.LogBuilder.Append("<UnitOfMeasurement>")
-                    beb.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
-                    beb.LogBuilder.Append("</UnitOfMeasurement>")
-                    beb.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
-                    beb.LogBuilder.Append("</ProductWeight>")
+                    _BuildXMLContainer.LogBuilder.Append("<ProductWeight>")
+                    _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
+                    _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+                    _BuildXMLContainer.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
+                    _BuildXMLContainer.LogBuilder.Append("</ProductWeight>")
 
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID <> "" Then beb.LogBuilder.Append("<VehicleID>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID & "</VehicleID>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID <> "" Then _BuildXMLContainer.LogBuilder.Append("<VehicleID>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID & "</VehicleID>")
 
 
                     'SCHEDULE B
-                    beb.LogBuilder.Append("<ScheduleB>")
-                    beb.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBNumber_Required & "</Number>")
+                    _BuildXMLContainer.LogBuilder.Append("<ScheduleB>")
+                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBNumber_Required & "</Number>")
 
                     'TR-16346
                     If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required <> _PSEDCommodityContentContainer.ScheduleBUnitOfMeasures.X Then
                         ' Quantity is left out for unit X. For every other unit, the validator has
                         ' required a non-zero quantity.
-                        beb.LogBuilder.Append("<Quantity>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBQuantity & "</Quantity>")
+                        _BuildXMLContainer.LogBuilder.Append("<Quantity>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBQuantity & "</Quantity>")
                     End If
 
-                    beb.LogBuilder.Append("<UnitOfMeasurement>")
-                    beb.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required.ToString & "</Code>")
-                    beb.LogBuilder.Append("</UnitOfMeasurement>")
-                    beb.LogBuilder.Append("</ScheduleB>")
+                    _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required.ToString & "</Code>")
+                    _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+                    _BuildXMLContainer.LogBuilder.Append("</ScheduleB>")
 
-                    beb.LogBuilder.Append("<ExportType>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.TranslateExportType & "</ExportType>")
-                    beb.LogBuilder.Append("<SEDTotalValue>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductTotalValue_Required & "</SEDTotalValue>")
+                    _BuildXMLContainer.LogBuilder.Append("<ExportType>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.TranslateExportType & "</ExportType>")
+                    _BuildXMLContainer.LogBuilder.Append("<SEDTotalValue>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductTotalValue_Required & "</SEDTotalValue>")
 
-                    beb.LogBuilder.Append("</Product>")
+                    _BuildXMLContainer.LogBuilder.Append("</Product>")
                 End With
             End If
 
@@ -379,52 +379,52 @@ Friend Class UpsShipmentProcessor
                 With _ShippingTransaction.InternationalForms.InvoiceForm
 
                     'optional fields
-                    If .InvoiceNumber <> "" Then beb.LogBuilder.Append("<InvoiceNumber>" & .InvoiceNumber & "</InvoiceNumber>")
-                    If .HasInvoiceDateBeenEntered = True Then beb.LogBuilder.Append("<InvoiceDate>" & ShippingUtilities.FormatDateCompact(.InvoiceDate) & "</InvoiceDate>")
-                    If .PurchaseOrderNumber <> "" Then beb.LogBuilder.Append("<PurchaseOrderNumber>" & .PurchaseOrderNumber & "</PurchaseOrderNumber>")
-                    If .TermOfShipment <> _PInvoiceForm.TermsOfShipment.None Then beb.LogBuilder.Append("<TermsOfShipment>" & .TermOfShipment.ToString & "</TermsOfShipment>")
+                    If .InvoiceNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<InvoiceNumber>" & .InvoiceNumber & "</InvoiceNumber>")
+                    If .HasInvoiceDateBeenEntered = True Then _BuildXMLContainer.LogBuilder.Append("<InvoiceDate>" & ShippingUtilities.FormatDateCompact(.InvoiceDate) & "</InvoiceDate>")
+                    If .PurchaseOrderNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PurchaseOrderNumber>" & .PurchaseOrderNumber & "</PurchaseOrderNumber>")
+                    If .TermOfShipment <> _PInvoiceForm.TermsOfShipment.None Then _BuildXMLContainer.LogBuilder.Append("<TermsOfShipment>" & .TermOfShipment.ToString & "</TermsOfShipment>")
 
 
                     'REQUIRED FIELDS
-                    beb.LogBuilder.Append("<ReasonForExport>" & .ReasonForExport_Required & "</ReasonForExport>")
+                    _BuildXMLContainer.LogBuilder.Append("<ReasonForExport>" & .ReasonForExport_Required & "</ReasonForExport>")
 
 
                     'optional fields
-                    If .Comments <> "" Then beb.LogBuilder.Append("<Comments>" & .Comments & "</Comments>")
-                    If .DeclarationStatement <> "" Then beb.LogBuilder.Append("<DeclarationStatement>" & .DeclarationStatement & "</DeclarationStatement>")
+                    If .Comments <> "" Then _BuildXMLContainer.LogBuilder.Append("<Comments>" & .Comments & "</Comments>")
+                    If .DeclarationStatement <> "" Then _BuildXMLContainer.LogBuilder.Append("<DeclarationStatement>" & .DeclarationStatement & "</DeclarationStatement>")
 
                     'optional fields
                     If .DiscountMonetaryValue <> 0 Then
                         ' A charge of zero is treated as not entered, so a zero discount or charge
                         ' cannot be sent explicitly. OtherCharges always sends its description,
                         ' even when it is empty.
-                        beb.LogBuilder.Append("<Discount>")
-                        beb.LogBuilder.Append("<MonetaryValue>" & .DiscountMonetaryValue & "</MonetaryValue>")
-                        beb.LogBuilder.Append("</Discount>")
+                        _BuildXMLContainer.LogBuilder.Append("<Discount>")
+                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .DiscountMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.LogBuilder.Append("</Discount>")
                     End If
 
                     If .FreightChargesMonetaryValue <> 0 Then
-                        beb.LogBuilder.Append("<FreightCharges>")
-                        beb.LogBuilder.Append("<MonetaryValue>" & .FreightChargesMonetaryValue & "</MonetaryValue>")
-                        beb.LogBuilder.Append("</FreightCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<FreightCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .FreightChargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.LogBuilder.Append("</FreightCharges>")
                     End If
 
                     If .InsuranceChargesMonetaryValue <> 0 Then
-                        beb.LogBuilder.Append("<InsuranceCharges>")
-                        beb.LogBuilder.Append("<MonetaryValue>" & .InsuranceChargesMonetaryValue & "</MonetaryValue>")
-                        beb.LogBuilder.Append("</InsuranceCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<InsuranceCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .InsuranceChargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.LogBuilder.Append("</InsuranceCharges>")
                     End If
 
                     If .OtherchargesMonetaryValue <> 0 Then
-                        beb.LogBuilder.Append("<OtherCharges>")
-                        beb.LogBuilder.Append("<MonetaryValue>" & .OtherchargesMonetaryValue & "</MonetaryValue>")
-                        beb.LogBuilder.Append("<Description>" & .OtherChargesDescription & "</Description>")
-                        beb.LogBuilder.Append("</OtherCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<OtherCharges>")
+                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .OtherchargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.LogBuilder.Append("<Description>" & .OtherChargesDescription & "</Description>")
+                        _BuildXMLContainer.LogBuilder.Append("</OtherCharges>")
                     End If
 
                     ' The currency code is always written for an invoice, even when none of the
                     ' charges above were sent.
-                    beb.LogBuilder.Append("<CurrencyCode>" & .MonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & .MonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
 
                 End With
 
@@ -435,12 +435,12 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                 'BLANKET PERIOD UNW-Z-82A66
-                beb.LogBuilder.Append("<BlanketPeriod>")
+                _BuildXMLContainer.LogBuilder.Append("<BlanketPeriod>")
                 ' ValidateInternationalForms requires both blanket dates for NAFTA CO, so both are
                 ' always written here.
-                beb.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodBeginDate_Required) & "</BeginDate>")
-                beb.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodEndDate_Required) & "</EndDate>")
-                beb.LogBuilder.Append("</BlanketPeriod>")
+                _BuildXMLContainer.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodBeginDate_Required) & "</BeginDate>")
+                _BuildXMLContainer.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodEndDate_Required) & "</EndDate>")
+                _BuildXMLContainer.LogBuilder.Append("</BlanketPeriod>")
 
 
             End If
@@ -455,32 +455,32 @@ Friend Class UpsShipmentProcessor
                 ' With a CO form, the CO export date is used when entered and the SED one
                 ' otherwise. The validator guarantees that one of the two exists, and this block
                 ' replaces the SED date block below so the tag is written only once.
-                beb.LogBuilder.Append("<ExportDate>")
+                _BuildXMLContainer.LogBuilder.Append("<ExportDate>")
                 If _ShippingTransaction.InternationalForms.COForm.HasExportDateBeenEntered = True Then
 
-                    beb.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.COForm.ExportDate_Required_Shared))
+                    _BuildXMLContainer.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.COForm.ExportDate_Required_Shared))
                 Else
                     'export date shared
-                    beb.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared))
+                    _BuildXMLContainer.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared))
 
                 End If
-                beb.LogBuilder.Append("</ExportDate>")
+                _BuildXMLContainer.LogBuilder.Append("</ExportDate>")
 
                 'UNW-IP-DD211
                 'EXPORTING CARRIER TAG
-                beb.LogBuilder.Append("<ExportingCarrier>")
+                _BuildXMLContainer.LogBuilder.Append("<ExportingCarrier>")
                 ' Same fallback as the export date: the CO carrier when set, otherwise the SED
                 ' carrier, one of which the validator guarantees.
                 If _ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared <> "" Then
 
-                    beb.LogBuilder.Append(_ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared)
+                    _BuildXMLContainer.LogBuilder.Append(_ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared)
 
                 Else
                     'exporting carrier shared
-                    beb.LogBuilder.Append(_ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared)
+                    _BuildXMLContainer.LogBuilder.Append(_ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared)
 
                 End If
-                beb.LogBuilder.Append("</ExportingCarrier>")
+                _BuildXMLContainer.LogBuilder.Append("</ExportingCarrier>")
 
 
             End If
@@ -491,60 +491,60 @@ Friend Class UpsShipmentProcessor
                 ' Skipped when a CO form is present, because the CO block above has already
                 ' written ExportDate and ExportingCarrier.
                 If _ShippingTransaction.InternationalForms.COForm.COFormFlag = False Then
-                    beb.LogBuilder.Append("<ExportDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared) & "</ExportDate>")
+                    _BuildXMLContainer.LogBuilder.Append("<ExportDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared) & "</ExportDate>")
                     'EXPORTING CARRIER
-                    beb.LogBuilder.Append("<ExportingCarrier>" & _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared & "</ExportingCarrier>")
+                    _BuildXMLContainer.LogBuilder.Append("<ExportingCarrier>" & _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared & "</ExportingCarrier>")
 
                 End If
                 'OPTIONAL
-                If _ShippingTransaction.InternationalForms.SEDForm.CarrierID <> "" Then beb.LogBuilder.Append("<CarrierID>" & _ShippingTransaction.InternationalForms.SEDForm.CarrierID & "</CarrierID>")
+                If _ShippingTransaction.InternationalForms.SEDForm.CarrierID <> "" Then _BuildXMLContainer.LogBuilder.Append("<CarrierID>" & _ShippingTransaction.InternationalForms.SEDForm.CarrierID & "</CarrierID>")
                 'UNW-IP-E33E2
                 'INBOND
-                beb.LogBuilder.Append("<InBondCode>" & _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required & "</InBondCode>")
+                _BuildXMLContainer.LogBuilder.Append("<InBondCode>" & _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required & "</InBondCode>")
                 'UNW-Z-C9619
                 'IF INBOND IS NOT "not in bond" the ENTRY NUMBER IS REQUIRED
                 If _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required <> _PSEDForm.InBondCodes.Not_in_Bond Then
                     ' Any in-bond code other than Not_in_Bond also sends the entry number.
-                    beb.LogBuilder.Append("<EntryNumber>" & _ShippingTransaction.InternationalForms.SEDForm.EntryNumber & "</EntryNumber>")
+                    _BuildXMLContainer.LogBuilder.Append("<EntryNumber>" & _ShippingTransaction.InternationalForms.SEDForm.EntryNumber & "</EntryNumber>")
                 End If
 
 
                 'UNW-IP-77E44
                 'POINT OF ORIGIN 
-                beb.LogBuilder.Append("<PointOfOrigin>" & _ShippingTransaction.InternationalForms.SEDForm.PointOfOrigin_Required & "</PointOfOrigin>")
+                _BuildXMLContainer.LogBuilder.Append("<PointOfOrigin>" & _ShippingTransaction.InternationalForms.SEDForm.PointOfOrigin_Required & "</PointOfOrigin>")
 
                 'UNW-E-05314
                 'MODE OF TRANSPORT
-                beb.LogBuilder.Append("<ModeOfTransport>" & _ShippingTransaction.InternationalForms.SEDForm.TranslateModeOfTransport & "</ModeOfTransport>")
+                _BuildXMLContainer.LogBuilder.Append("<ModeOfTransport>" & _ShippingTransaction.InternationalForms.SEDForm.TranslateModeOfTransport & "</ModeOfTransport>")
 
                 'UNW-IP-0B533
                 'PORT OF EXPORT
-                If _ShippingTransaction.InternationalForms.SEDForm.PortOfExport <> "" Then beb.LogBuilder.Append("<PortOfExport>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfExport & "</PortOfExport>")
+                If _ShippingTransaction.InternationalForms.SEDForm.PortOfExport <> "" Then _BuildXMLContainer.LogBuilder.Append("<PortOfExport>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfExport & "</PortOfExport>")
 
                 'UNW-IP
                 'PORT OF UNLOADING
-                If _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading <> "" Then beb.LogBuilder.Append("<PortOfUnloading>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading & "</PortOfUnloading>")
+                If _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading <> "" Then _BuildXMLContainer.LogBuilder.Append("<PortOfUnloading>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading & "</PortOfUnloading>")
 
                 'loading pier
-                If _ShippingTransaction.InternationalForms.SEDForm.LoadingPier <> "" Then beb.LogBuilder.Append("<LoadingPier>" & _ShippingTransaction.InternationalForms.SEDForm.LoadingPier & "</LoadingPier>")
+                If _ShippingTransaction.InternationalForms.SEDForm.LoadingPier <> "" Then _BuildXMLContainer.LogBuilder.Append("<LoadingPier>" & _ShippingTransaction.InternationalForms.SEDForm.LoadingPier & "</LoadingPier>")
 
                 'PARTIES TO TRANSACTION UNW-IP-C7AB1
-                beb.LogBuilder.Append("<PartiesToTransaction>" & _ShippingTransaction.InternationalForms.SEDForm.TranslatePartiesToTransaction & "</PartiesToTransaction>")
+                _BuildXMLContainer.LogBuilder.Append("<PartiesToTransaction>" & _ShippingTransaction.InternationalForms.SEDForm.TranslatePartiesToTransaction & "</PartiesToTransaction>")
 
                 'UNW-IP-87460
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.SEDForm.RoutedExportTransactionIndicator = True Then
-                    beb.LogBuilder.Append("<RoutedExportTransactionIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<RoutedExportTransactionIndicator/>")
                 End If
 
                 'UNW-IP-99354
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.SEDForm.ContainerizedIndicator = True Then
-                    beb.LogBuilder.Append("<ContainerizedIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<ContainerizedIndicator/>")
                 End If
 
                 'UNW-LIC
-                beb.LogBuilder.Append("<License>")
+                _BuildXMLContainer.LogBuilder.Append("<License>")
 
                 'UNW-Z-57F50
                 'EXCEPTION CODE OR LICENSE NUMBER AND DATE REQUIRED
@@ -552,82 +552,82 @@ Friend Class UpsShipmentProcessor
                 If _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode = _PSEDForm.LicenseExceptionCodes.None Then
                     ' Without an exception code, the license number and date are sent, and the
                     ' validator has required both. With an exception code, only the code goes out.
-                    beb.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseNumber & "</Number>")
-                    beb.LogBuilder.Append("<Date>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.LicenseDate) & "</Date>")
+                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseNumber & "</Number>")
+                    _BuildXMLContainer.LogBuilder.Append("<Date>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.LicenseDate) & "</Date>")
                 Else
-                    beb.LogBuilder.Append("<ExceptionCode>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode.ToString & "</ExceptionCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<ExceptionCode>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode.ToString & "</ExceptionCode>")
                 End If
-                beb.LogBuilder.Append("</License>")
+                _BuildXMLContainer.LogBuilder.Append("</License>")
 
                 'UNW-IP-38BD1 ECCN NUMBER
                 Select Case _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode
                     ' The ECCN number is written only for these five exception codes; for all
                     ' others it is left out.
                     Case _PSEDForm.LicenseExceptionCodes.CIV, _PSEDForm.LicenseExceptionCodes.CTP, _PSEDForm.LicenseExceptionCodes.ENC, _PSEDForm.LicenseExceptionCodes.KMI, _PSEDForm.LicenseExceptionCodes.LVS
-                        beb.LogBuilder.Append("<ECCNNumber>" & _ShippingTransaction.InternationalForms.SEDForm.ECCNNumber & "</ECCNNumber>")
+                        _BuildXMLContainer.LogBuilder.Append("<ECCNNumber>" & _ShippingTransaction.InternationalForms.SEDForm.ECCNNumber & "</ECCNNumber>")
                 End Select
 
             End If
 
             ' Closes the element opened under the same four-flag condition at the top.
-            beb.LogBuilder.Append("</InternationalForms>")
+            _BuildXMLContainer.LogBuilder.Append("</InternationalForms>")
 
         End If
 
     End Sub
 
 
-    Private Sub BuildShipConfirmXML(_AccessRequestServiceSettings As UPSLicenseCredentials, _ShippingTransaction As ShippingTransaction, ValidatedServiceCode As String, beb As ResponseBase)
+    Private Sub BuildShipConfirmXML(_AccessRequestServiceSettings As UPSLicenseCredentials, _ShippingTransaction As ShippingTransaction, ValidatedServiceCode As String, _BuildXMLContainer As ResponseBase)
 
         ' Two complete documents, each with its own XML declaration, are appended to the same
         ' buffer: first the access request with the credentials, then the shipment request.
         ' LogBuilder is also returned to the caller as the request text.
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        beb.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        beb.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        beb.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        beb.LogBuilder.Append("</AccessRequest>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
 
-        beb.LogBuilder.Append("<?xml version=""1.0""?>")
-        beb.LogBuilder.Append("<ShipmentConfirmRequest xml:lang=""en-US"">")
-        beb.LogBuilder.Append("<Request>")
-        beb.LogBuilder.Append("<TransactionReference>")
-        beb.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        beb.LogBuilder.Append("</TransactionReference>")
-        beb.LogBuilder.Append("<RequestAction>ShipConfirm</RequestAction>")
+        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.LogBuilder.Append("<ShipmentConfirmRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.LogBuilder.Append("<Request>")
+        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.LogBuilder.Append("<RequestAction>ShipConfirm</RequestAction>")
         ' AddressValidationFlag switches the carrier between validating and not validating the
         ' address. Nothing else in this request changes with it.
         If _ShippingTransaction.AddressValidationFlag = True Then
-            beb.LogBuilder.Append("<RequestOption>validate</RequestOption>")
+            _BuildXMLContainer.LogBuilder.Append("<RequestOption>validate</RequestOption>")
         Else
-            beb.LogBuilder.Append("<RequestOption>nonvalidate</RequestOption>")
+            _BuildXMLContainer.LogBuilder.Append("<RequestOption>nonvalidate</RequestOption>")
         End If
-        beb.LogBuilder.Append("</Request>")
-        beb.LogBuilder.Append("<LabelSpecification>")
-        beb.LogBuilder.Append("<LabelPrintMethod>")
-        beb.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
-        beb.LogBuilder.Append("</LabelPrintMethod>")
+        _BuildXMLContainer.LogBuilder.Append("</Request>")
+        _BuildXMLContainer.LogBuilder.Append("<LabelSpecification>")
+        _BuildXMLContainer.LogBuilder.Append("<LabelPrintMethod>")
+        _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
+        _BuildXMLContainer.LogBuilder.Append("</LabelPrintMethod>")
         ' EPL and SPL get a fixed 4 by 6 stock size. Every other format gets the user agent and an
         ' image format instead, and the same LabelFormat name is used as both print method and
         ' image code.
         If _ShippingTransaction.LabelFormat = UPSShippingService.LabelFormats.EPL OrElse _ShippingTransaction.LabelFormat = UPSShippingService.LabelFormats.SPL Then
-            beb.LogBuilder.Append("<LabelStockSize>")
-            beb.LogBuilder.Append("<Height>4</Height>")
-            beb.LogBuilder.Append("<Width>6</Width>")
-            beb.LogBuilder.Append("</LabelStockSize>")
+            _BuildXMLContainer.LogBuilder.Append("<LabelStockSize>")
+            _BuildXMLContainer.LogBuilder.Append("<Height>4</Height>")
+            _BuildXMLContainer.LogBuilder.Append("<Width>6</Width>")
+            _BuildXMLContainer.LogBuilder.Append("</LabelStockSize>")
         Else
             ' ProcessShipConfirm rejects GIF with an empty user agent. Other formats on this
             ' branch pass through with whatever the transaction holds.
-            beb.LogBuilder.Append("<HTTPUserAgent>" & _ShippingTransaction.HTTPUserAgent & "</HTTPUserAgent>")
+            _BuildXMLContainer.LogBuilder.Append("<HTTPUserAgent>" & _ShippingTransaction.HTTPUserAgent & "</HTTPUserAgent>")
 
-            beb.LogBuilder.Append("<LabelImageFormat>")
-            beb.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
-            beb.LogBuilder.Append("</LabelImageFormat>")
+            _BuildXMLContainer.LogBuilder.Append("<LabelImageFormat>")
+            _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
+            _BuildXMLContainer.LogBuilder.Append("</LabelImageFormat>")
         End If
 
-        beb.LogBuilder.Append("</LabelSpecification>")
-        beb.LogBuilder.Append("<Shipment>")
+        _BuildXMLContainer.LogBuilder.Append("</LabelSpecification>")
+        _BuildXMLContainer.LogBuilder.Append("<Shipment>")
 
         'optional
         'negotiated rates
@@ -636,9 +636,9 @@ Friend Class UpsShipmentProcessor
 
             ' Only the indicator is sent. The negotiated total is read back in
             ' BuildConfirmResponseObject and BuildAcceptResponseObject when the reply contains it.
-            beb.LogBuilder.Append("<RateInformation>")
-            beb.LogBuilder.Append("<NegotiatedRatesIndicator/>")
-            beb.LogBuilder.Append("</RateInformation>")
+            _BuildXMLContainer.LogBuilder.Append("<RateInformation>")
+            _BuildXMLContainer.LogBuilder.Append("<NegotiatedRatesIndicator/>")
+            _BuildXMLContainer.LogBuilder.Append("</RateInformation>")
 
 
         End If
@@ -648,9 +648,9 @@ Friend Class UpsShipmentProcessor
 
             ' The return service code goes into the request as is. Its validity depends on
             ' ValidateReturnServiceInformation and ValidateEmailNotifications.
-            beb.LogBuilder.Append("<ReturnService>")
-            beb.LogBuilder.Append("<Code>" & _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode & "</Code>")
-            beb.LogBuilder.Append("</ReturnService>")
+            _BuildXMLContainer.LogBuilder.Append("<ReturnService>")
+            _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode & "</Code>")
+            _BuildXMLContainer.LogBuilder.Append("</ReturnService>")
 
         End If
 
@@ -658,62 +658,62 @@ Friend Class UpsShipmentProcessor
         'OPTIONAL SHIPMENT DESCRIPTION
         'CHECKED
         If _ShippingTransaction.InternationalAttributes.ShipmentDescription <> "" Then
-            beb.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalAttributes.ShipmentDescription & "</Description>")
+            _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalAttributes.ShipmentDescription & "</Description>")
         End If
 
         If _ShippingTransaction.InternationalAttributes.DocumentsOnlyFlag = True Then
-            beb.LogBuilder.Append("<DocumentsOnly/>")
+            _BuildXMLContainer.LogBuilder.Append("<DocumentsOnly/>")
         End If
 
         'Write the shipper information to memory
         '-------------------------------------
         With _ShippingTransaction.ShipperInformation_Required
-            beb.LogBuilder.Append("<Shipper>")
-            beb.LogBuilder.Append("<Name>" & .CompanyOrName_Required & "</Name>")
-            If .AttentionTo <> "" Then beb.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
-            If .PhoneNumber <> "" Then beb.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-            If .FaxNumber <> "" Then beb.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
-            If .TaxIDNumber <> "" Then beb.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
-            If .EmailAddress <> "" Then beb.LogBuilder.Append("<EMailAddress>" & .EmailAddress & "</EMailAddress>")
+            _BuildXMLContainer.LogBuilder.Append("<Shipper>")
+            _BuildXMLContainer.LogBuilder.Append("<Name>" & .CompanyOrName_Required & "</Name>")
+            If .AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+            If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+            If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+            If .TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
+            If .EmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & .EmailAddress & "</EMailAddress>")
 
-            beb.LogBuilder.Append("<ShipperNumber>" & .UPSAccountNumber_Required & "</ShipperNumber>")
-            beb.LogBuilder.Append("<Address>")
-            beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-            If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-            If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-            beb.LogBuilder.Append("<City>" & .City_Required & "</City>")
-            If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-            If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-            beb.LogBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
-            beb.LogBuilder.Append("</Address>")
-            beb.LogBuilder.Append("</Shipper>")
+            _BuildXMLContainer.LogBuilder.Append("<ShipperNumber>" & .UPSAccountNumber_Required & "</ShipperNumber>")
+            _BuildXMLContainer.LogBuilder.Append("<Address>")
+            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
+            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
+            _BuildXMLContainer.LogBuilder.Append("</Address>")
+            _BuildXMLContainer.LogBuilder.Append("</Shipper>")
         End With
 
         'Write the Ship To information to memory
         '-----------------------------------------
         With _ShippingTransaction.ConsigneeInformation
-            beb.LogBuilder.Append("<ShipTo>")
-            If .LocationID <> "" Then beb.LogBuilder.Append("<LocationID>" & .LocationID & "</LocationID>")
-            beb.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-            If .AttentionTo <> "" Then beb.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
-            If .TaxIDNumber <> "" Then beb.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
-            If .PhoneNumber <> "" Then beb.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-            If .FaxNumber <> "" Then beb.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
-            If .EmailAddress <> "" Then beb.LogBuilder.Append("<EmailAddress>" & .EmailAddress & "</EmailAddress>")
-            beb.LogBuilder.Append("<Address>")
-            beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-            If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-            If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-            beb.LogBuilder.Append("<City>" & .City & "</City>")
-            If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-            If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-            beb.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+            _BuildXMLContainer.LogBuilder.Append("<ShipTo>")
+            If .LocationID <> "" Then _BuildXMLContainer.LogBuilder.Append("<LocationID>" & .LocationID & "</LocationID>")
+            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+            If .AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+            If .TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
+            If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+            If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+            If .EmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<EmailAddress>" & .EmailAddress & "</EmailAddress>")
+            _BuildXMLContainer.LogBuilder.Append("<Address>")
+            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+            _BuildXMLContainer.LogBuilder.Append("<City>" & .City & "</City>")
+            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
 
             ' ResidentialAddress is an empty element and has to stay inside Address.
-            If .ResidentialFlag = True Then beb.LogBuilder.Append("<ResidentialAddress/>")
+            If .ResidentialFlag = True Then _BuildXMLContainer.LogBuilder.Append("<ResidentialAddress/>")
 
-            beb.LogBuilder.Append("</Address>")
-            beb.LogBuilder.Append("</ShipTo>")
+            _BuildXMLContainer.LogBuilder.Append("</Address>")
+            _BuildXMLContainer.LogBuilder.Append("</ShipTo>")
         End With
 
         'OPTIONAL SHIP FROM (CUSTOMER) CONTAINER
@@ -724,24 +724,24 @@ Friend Class UpsShipmentProcessor
             With _ShippingTransaction.AlternateShipFromInformation
                 ' Only written when the alternate ship-from is flagged. A return service requires
                 ' it, and its country then decides the service code.
-                beb.LogBuilder.Append("<ShipFrom>")
-                beb.LogBuilder.Append("<CompanyName>" & .CompanyOrName & "</CompanyName>")
-                If _ShippingTransaction.AlternateShipFromInformation.AttentionTo <> "" Then beb.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+                _BuildXMLContainer.LogBuilder.Append("<ShipFrom>")
+                _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName & "</CompanyName>")
+                If _ShippingTransaction.AlternateShipFromInformation.AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
 
-                If .PhoneNumber <> "" Then beb.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-                If .FaxNumber <> "" Then beb.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+                If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+                If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
 
-                beb.LogBuilder.Append("<Address>")
-                beb.LogBuilder.Append("<AddressLine1>" & .StreetAddress & "</AddressLine1>")
-                If .RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                If .Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                _BuildXMLContainer.LogBuilder.Append("<Address>")
+                _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress & "</AddressLine1>")
+                If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
 
-                beb.LogBuilder.Append("<City>" & .City & "</City>")
-                If .StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                If .PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                beb.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
-                beb.LogBuilder.Append("</Address>")
-                beb.LogBuilder.Append("</ShipFrom>")
+                _BuildXMLContainer.LogBuilder.Append("<City>" & .City & "</City>")
+                If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.LogBuilder.Append("</Address>")
+                _BuildXMLContainer.LogBuilder.Append("</ShipFrom>")
             End With
         End If
 
@@ -750,13 +750,13 @@ Friend Class UpsShipmentProcessor
 
             ' SoldTo is written for a NAFTA CO or an invoice form, matching the forms for which
             ' SanitizeShippingTransaction cleans the sold-to fields.
-            beb.LogBuilder.Append("<SoldTo>")
+            _BuildXMLContainer.LogBuilder.Append("<SoldTo>")
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
                 ' The option is only sent for NAFTA CO. For an invoice alone, the option is
                 ' ignored and the full details below are always written.
                 If _ShippingTransaction.InternationalForms.SoldToObject.SoldToOption <> _PSoldToContainer.SoldToOptions.None Then
-                    beb.LogBuilder.Append("<Option>" & _ShippingTransaction.InternationalForms.SoldToObject.GetSoldToCode() & "</Option>")
+                    _BuildXMLContainer.LogBuilder.Append("<Option>" & _ShippingTransaction.InternationalForms.SoldToObject.GetSoldToCode() & "</Option>")
                 End If
             End If
 
@@ -765,187 +765,187 @@ Friend Class UpsShipmentProcessor
             ' details are both written.
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True OrElse (_ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True AndAlso _ShippingTransaction.InternationalForms.SoldToObject.SoldToOption = _PSoldToContainer.SoldToOptions.None) Then
 
-                beb.LogBuilder.Append("<CompanyName>" & _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName & "</CompanyName>")
-                beb.LogBuilder.Append("<AttentionName>" & _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo & "</AttentionName>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber <> "" Then beb.LogBuilder.Append("<TaxIdentificationNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber & "</TaxIdentificationNumber>")
-                beb.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber & "</PhoneNumber>")
-                beb.LogBuilder.Append("<Address>")
-                beb.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress & "</AddressLine1>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite & "</AddressLine2>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.Department <> "" Then beb.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.InternationalForms.SoldToObject.Department & "</AddressLine3>")
-                beb.LogBuilder.Append("<City>" & _ShippingTransaction.InternationalForms.SoldToObject.City & "</City>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode <> "" Then beb.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode & "</StateProvinceCode>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.PostalCode <> "" Then beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.InternationalForms.SoldToObject.PostalCode & "</PostalCode>")
-                beb.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.InternationalForms.SoldToObject.CountryCode & "</CountryCode>")
-                beb.LogBuilder.Append("</Address>")
+                _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName & "</CompanyName>")
+                _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo & "</AttentionName>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber & "</TaxIdentificationNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber & "</PhoneNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<Address>")
+                _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress & "</AddressLine1>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite & "</AddressLine2>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.InternationalForms.SoldToObject.Department & "</AddressLine3>")
+                _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.InternationalForms.SoldToObject.City & "</City>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode & "</StateProvinceCode>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.InternationalForms.SoldToObject.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.InternationalForms.SoldToObject.CountryCode & "</CountryCode>")
+                _BuildXMLContainer.LogBuilder.Append("</Address>")
             End If
 
-            beb.LogBuilder.Append("</SoldTo>")
+            _BuildXMLContainer.LogBuilder.Append("</SoldTo>")
 
         End If
 
         'PAYMENT INFORMATION
         'BEGIN SHIPMENT PAYMENT INFO, NODE 3, CONTAINS ITEMIZED CHARGES TAG <ShipmentCharge>
-        beb.LogBuilder.Append("<ItemizedPaymentInformation>")
+        _BuildXMLContainer.LogBuilder.Append("<ItemizedPaymentInformation>")
 
         'Add the shipment charges to memory (whoever is paying for these charges is found below)
         '-----------------------------------------------------------------
         ' Transportation Charges
-        beb.LogBuilder.Append("<ShipmentCharge>")
-        beb.LogBuilder.Append("<Type>01</Type>")
+        _BuildXMLContainer.LogBuilder.Append("<ShipmentCharge>")
+        _BuildXMLContainer.LogBuilder.Append("<Type>01</Type>")
 
         Select Case _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.TransportationChargesPaymentOption
             Case _TransportationPaymentContainer.TransportationPaymentOptions.Prepaid 'Billing
                 'Indicates that the transportation charges are to be paid by the shipper
 
-                beb.LogBuilder.Append("<BillShipper>")
+                _BuildXMLContainer.LogBuilder.Append("<BillShipper>")
 
                 If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillShippersUPSAccountNumber Then
 
                     ' Billing the shipper's account reuses the shipper number written in the
                     ' Shipper block; no separate account field is read.
-                    beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
+                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
                 Else
                     'BILL TO CREDIT CARD SECTION
-                    beb.LogBuilder.Append("<CreditCard>")
-                    beb.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
-                    beb.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
+                    _BuildXMLContainer.LogBuilder.Append("<CreditCard>")
+                    _BuildXMLContainer.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
+                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
                     ' The expiration date is sent as month and year only, through FormatMonthYear.
                     ' ValidateCreditCardInformation has checked that a date was entered.
-                    beb.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
-                    If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then beb.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
+                    If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
                     'BillShipper Address must be supplied for verification.
                     If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.MinimalFieldsUsed = True Then
                         ' The billing address is sent only when MinimalFieldsUsed is True.
                         ' Otherwise the card goes out with number, type, expiry and the optional
                         ' security code alone.
-                        beb.LogBuilder.Append("<Address>")
-                        beb.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then beb.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
-                        beb.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
-                        beb.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
-                        beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
-                        beb.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
-                        beb.LogBuilder.Append("</Address>")
+                        _BuildXMLContainer.LogBuilder.Append("<Address>")
+                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
+                        _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
+                        _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
+                        _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
+                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
+                        _BuildXMLContainer.LogBuilder.Append("</Address>")
                     End If
-                    beb.LogBuilder.Append("</CreditCard>")
+                    _BuildXMLContainer.LogBuilder.Append("</CreditCard>")
                 End If
-                beb.LogBuilder.Append("</BillShipper>")
+                _BuildXMLContainer.LogBuilder.Append("</BillShipper>")
             Case _TransportationPaymentContainer.TransportationPaymentOptions.BillReceiver 'Consignee Billed
 
-                beb.LogBuilder.Append("<BillReceiver>")
-                beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                beb.LogBuilder.Append("<Address>")
-                beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
-                beb.LogBuilder.Append("</Address>")
-                beb.LogBuilder.Append("</BillReceiver>")
+                _BuildXMLContainer.LogBuilder.Append("<BillReceiver>")
+                _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<Address>")
+                _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.LogBuilder.Append("</Address>")
+                _BuildXMLContainer.LogBuilder.Append("</BillReceiver>")
 
 
 
             Case _TransportationPaymentContainer.TransportationPaymentOptions.BillThirdPartyShipper 'Bill Thirdparty
-                beb.LogBuilder.Append("<BillThirdParty>")
-                beb.LogBuilder.Append("<BillThirdPartyShipper>")
-                beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                beb.LogBuilder.Append("<ThirdParty>")
-                beb.LogBuilder.Append("<Address>")
-                beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.PostalCode & "</PostalCode>")
-                beb.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode.ToString & "</CountryCode>")
-                beb.LogBuilder.Append("</Address>")
-                beb.LogBuilder.Append("</ThirdParty>")
-                beb.LogBuilder.Append("</BillThirdPartyShipper>")
-                beb.LogBuilder.Append("</BillThirdParty>")
+                _BuildXMLContainer.LogBuilder.Append("<BillThirdParty>")
+                _BuildXMLContainer.LogBuilder.Append("<BillThirdPartyShipper>")
+                _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<ThirdParty>")
+                _BuildXMLContainer.LogBuilder.Append("<Address>")
+                _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.LogBuilder.Append("</Address>")
+                _BuildXMLContainer.LogBuilder.Append("</ThirdParty>")
+                _BuildXMLContainer.LogBuilder.Append("</BillThirdPartyShipper>")
+                _BuildXMLContainer.LogBuilder.Append("</BillThirdParty>")
 
             ' Any transportation option not listed above is sent as ConsigneeBilled.
             Case Else
-                beb.LogBuilder.Append("<ConsigneeBilled />")
+                _BuildXMLContainer.LogBuilder.Append("<ConsigneeBilled />")
         End Select
 
-        beb.LogBuilder.Append("</ShipmentCharge>")
+        _BuildXMLContainer.LogBuilder.Append("</ShipmentCharge>")
 
 
         'Duties and taxes shipment charge
         If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.DutiesAndTaxesPaymentOption <> _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.None Then
             ' A duties and taxes charge is written only when a payer was chosen. The
             ' transportation charge above is always written.
-            beb.LogBuilder.Append("<ShipmentCharge>")
+            _BuildXMLContainer.LogBuilder.Append("<ShipmentCharge>")
 
-            beb.LogBuilder.Append("<Type>02</Type>")
+            _BuildXMLContainer.LogBuilder.Append("<Type>02</Type>")
 
 
             Select Case _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.DutiesAndTaxesPaymentOption
 
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.Prepaid
                     'Indicates that the duties and taxes charges are to be paid by the shipper (which is sent BY the shipper)
-                    beb.LogBuilder.Append("<BillShipper>")
+                    _BuildXMLContainer.LogBuilder.Append("<BillShipper>")
 
                     If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillShippersUPSAccountNumber Then
 
-                        beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
+                        _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
 
                     Else
-                        beb.LogBuilder.Append("<CreditCard>")
-                        beb.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
-                        beb.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
-                        beb.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then beb.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
+                        _BuildXMLContainer.LogBuilder.Append("<CreditCard>")
+                        _BuildXMLContainer.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
+                        _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
+                        _BuildXMLContainer.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
 
                         'Address must be supplied for this field
                         If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.MinimalFieldsUsed = True Then
-                            beb.LogBuilder.Append("<Address>")
-                            beb.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
-                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then beb.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
-                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then beb.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
-                            beb.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
-                            beb.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
-                            beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
-                            beb.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
-                            beb.LogBuilder.Append("</Address>")
+                            _BuildXMLContainer.LogBuilder.Append("<Address>")
+                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
+                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
+                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
+                            _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
+                            _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
+                            _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
+                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
+                            _BuildXMLContainer.LogBuilder.Append("</Address>")
                         End If
 
-                        beb.LogBuilder.Append("</CreditCard>")
+                        _BuildXMLContainer.LogBuilder.Append("</CreditCard>")
 
                     End If
 
-                    beb.LogBuilder.Append("</BillShipper>")
+                    _BuildXMLContainer.LogBuilder.Append("</BillShipper>")
 
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.BillReceiver
 
-                    beb.LogBuilder.Append("<BillReceiver>")
-                    beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                    beb.LogBuilder.Append("<Address>")
-                    beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
-                    beb.LogBuilder.Append("</Address>")
-                    beb.LogBuilder.Append("</BillReceiver>")
+                    _BuildXMLContainer.LogBuilder.Append("<BillReceiver>")
+                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                    _BuildXMLContainer.LogBuilder.Append("<Address>")
+                    _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
+                    _BuildXMLContainer.LogBuilder.Append("</Address>")
+                    _BuildXMLContainer.LogBuilder.Append("</BillReceiver>")
 
 
                     'CONSIGNEE BILLED DOES NOT APPLY TO DUTIES AND TAXES ON A UPS RESPONSE (NONE AVAILABLE)
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.BillThirdPartyConsignee
                     'Indicates that the duties and taxes charges are to be paid by a third party (which is found in the following group of information and sent BY the shipper)
-                    beb.LogBuilder.Append("<BillThirdParty>")
-                    beb.LogBuilder.Append("<BillThirdPartyConsignee>")
-                    beb.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                    beb.LogBuilder.Append("<ThirdParty>")
-                    beb.LogBuilder.Append("<Address>")
-                    beb.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.PostalCode & "</PostalCode>")
-                    beb.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode.ToString & "</CountryCode>")
-                    beb.LogBuilder.Append("</Address>")
-                    beb.LogBuilder.Append("</ThirdParty>")
-                    beb.LogBuilder.Append("</BillThirdPartyConsignee>")
-                    beb.LogBuilder.Append("</BillThirdParty>")
+                    _BuildXMLContainer.LogBuilder.Append("<BillThirdParty>")
+                    _BuildXMLContainer.LogBuilder.Append("<BillThirdPartyConsignee>")
+                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                    _BuildXMLContainer.LogBuilder.Append("<ThirdParty>")
+                    _BuildXMLContainer.LogBuilder.Append("<Address>")
+                    _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.PostalCode & "</PostalCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode.ToString & "</CountryCode>")
+                    _BuildXMLContainer.LogBuilder.Append("</Address>")
+                    _BuildXMLContainer.LogBuilder.Append("</ThirdParty>")
+                    _BuildXMLContainer.LogBuilder.Append("</BillThirdPartyConsignee>")
+                    _BuildXMLContainer.LogBuilder.Append("</BillThirdParty>")
             End Select
 
-            beb.LogBuilder.Append("</ShipmentCharge>")
+            _BuildXMLContainer.LogBuilder.Append("</ShipmentCharge>")
         End If
 
         ' The split duty/VAT indicator belongs inside ItemizedPaymentInformation, after the
         ' charges, so it must stay before the closing tag below.
         If _ShippingTransaction.ShipmentPaymentInformation.SplitDutyVATFlag = True Then
 
-            beb.LogBuilder.Append("<SplitDutyVATIndicator />")
+            _BuildXMLContainer.LogBuilder.Append("<SplitDutyVATIndicator />")
         End If
 
-        beb.LogBuilder.Append("</ItemizedPaymentInformation>")
+        _BuildXMLContainer.LogBuilder.Append("</ItemizedPaymentInformation>")
 
 
         '************************************
@@ -953,7 +953,7 @@ Friend Class UpsShipmentProcessor
         '***********************************
         If _ShippingTransaction.GoodsNotInFreeCirculationFlag = True Then
 
-            beb.LogBuilder.Append("<GoodsNotInFreeCirculationIndicator />")
+            _BuildXMLContainer.LogBuilder.Append("<GoodsNotInFreeCirculationIndicator />")
 
         End If
 
@@ -963,50 +963,50 @@ Friend Class UpsShipmentProcessor
         If _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue <> "" Then
             ' A reference is written only when its value is non-empty. A code without a value is
             ' silently left out.
-            beb.LogBuilder.Append("<ReferenceNumber>")
+            _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
             ' The bar code indicator goes first inside ReferenceNumber.
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.ShipmentReferenceField1 Then
-                beb.LogBuilder.Append("<BarCodeIndicator/>")
+                _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
             End If
-            beb.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue & "</Value>")
+            _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue & "</Value>")
             'CODE OPTION
             If _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode <> "" Then
-                beb.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode & "</Code>")
+                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode & "</Code>")
             End If
-            beb.LogBuilder.Append("</ReferenceNumber>")
+            _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
         End If
 
         'SHIPMENT REF2
         If _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue <> "" Then
-            beb.LogBuilder.Append("<ReferenceNumber>")
+            _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.ShipmentReferenceField2 Then
-                beb.LogBuilder.Append("<BarCodeIndicator/>")
+                _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
             End If
-            beb.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue & "</Value>")
+            _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue & "</Value>")
 
             'CODE OPTION
             If _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode <> "" Then
-                beb.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode & "</Code>")
+                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode & "</Code>")
             End If
-            beb.LogBuilder.Append("</ReferenceNumber>")
+            _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
         End If
 
         'Service of this shipment
-        beb.LogBuilder.Append("<Service>")
+        _BuildXMLContainer.LogBuilder.Append("<Service>")
         ' ValidatedServiceCode comes from GetShippingServiceCode and is never empty here, since an
         ' empty code stops the confirm before the request is built.
-        beb.LogBuilder.Append("<Code>" & ValidatedServiceCode & "</Code>")
-        beb.LogBuilder.Append("</Service>")
+        _BuildXMLContainer.LogBuilder.Append("<Code>" & ValidatedServiceCode & "</Code>")
+        _BuildXMLContainer.LogBuilder.Append("</Service>")
 
         'GRAND TOTAL VALUE
         If _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly <> 0 Then
             'GRAND TOTAL VALUE
-            beb.LogBuilder.Append("<InvoiceLineTotal>")
+            _BuildXMLContainer.LogBuilder.Append("<InvoiceLineTotal>")
             'CURRENCY CODE
-            beb.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.InvoiceLineCurrencyCode_USOriginOnly.ToString & "</CurrencyCode>")
+            _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.InvoiceLineCurrencyCode_USOriginOnly.ToString & "</CurrencyCode>")
             'MONETARY VALUE
-            beb.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly & "</MonetaryValue>")
-            beb.LogBuilder.Append("</InvoiceLineTotal>")
+            _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly & "</MonetaryValue>")
+            _BuildXMLContainer.LogBuilder.Append("</InvoiceLineTotal>")
 
         End If
 
@@ -1025,52 +1025,52 @@ Friend Class UpsShipmentProcessor
             ' Keep this condition in step with the blocks written inside it. It includes all four
             ' form flags, so InternationalForms is only ever written inside
             ' ShipmentServiceOptions.
-            beb.LogBuilder.Append("<ShipmentServiceOptions>")
+            _BuildXMLContainer.LogBuilder.Append("<ShipmentServiceOptions>")
             'MUST ALWAYS WRITE INTERNATIONALFORM SECTION
-            PopulateInternationalForms(_ShippingTransaction, beb)
+            PopulateInternationalForms(_ShippingTransaction, _BuildXMLContainer)
 
             'SHIPMENT TAG FLAGS (NODE 2)
             'Is this a saturday delivery item
             If _ShippingTransaction.ShipmentServiceOptions.SaturdayDeliveryFlag = True Then
-                beb.LogBuilder.Append("<SaturdayDelivery/>") 'Disclaimer Section 4.5
+                _BuildXMLContainer.LogBuilder.Append("<SaturdayDelivery/>") 'Disclaimer Section 4.5
             End If
 
             If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.OnCallAirFlag = True Then
-                beb.LogBuilder.Append("<OnCallAir>")
-                beb.LogBuilder.Append("<PickupDetails>")
+                _BuildXMLContainer.LogBuilder.Append("<OnCallAir>")
+                _BuildXMLContainer.LogBuilder.Append("<PickupDetails>")
                 'PICKUPDATE IS OPTIONAL ONLY THE REST OF THE TAGS ARE REQUIRED
                 If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.HasPickUpDateBeenEntered = True Then
                     ' ValidateOnCallAirInformation rejects a missing pickup date, so on the
                     ' confirm path this test always passes and PickupDate is always written.
-                    beb.LogBuilder.Append("<PickupDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpDate_Required) & "</PickupDate>")
+                    _BuildXMLContainer.LogBuilder.Append("<PickupDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpDate_Required) & "</PickupDate>")
                 End If
-                beb.LogBuilder.Append("<EarliestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.EarliestTimeReady_Required & "</EarliestTimeReady>")
-                beb.LogBuilder.Append("<LatestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.LatestTimeReady_Required & "</LatestTimeReady>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom <> "" Then beb.LogBuilder.Append("<SuiteRoomID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom & "</SuiteRoomID>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor <> "" Then beb.LogBuilder.Append("<FloorID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor & "</FloorID>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation <> "" Then beb.LogBuilder.Append("<Location>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation & "</Location>")
-                beb.LogBuilder.Append("<ContactInfo>")
-                beb.LogBuilder.Append("<Name>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactName_Required & "</Name>")
-                beb.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactPhoneNumber_Required & "</PhoneNumber>")
-                beb.LogBuilder.Append("</ContactInfo>")
-                beb.LogBuilder.Append("</PickupDetails>")
-                beb.LogBuilder.Append("</OnCallAir>")
+                _BuildXMLContainer.LogBuilder.Append("<EarliestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.EarliestTimeReady_Required & "</EarliestTimeReady>")
+                _BuildXMLContainer.LogBuilder.Append("<LatestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.LatestTimeReady_Required & "</LatestTimeReady>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom <> "" Then _BuildXMLContainer.LogBuilder.Append("<SuiteRoomID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom & "</SuiteRoomID>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor <> "" Then _BuildXMLContainer.LogBuilder.Append("<FloorID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor & "</FloorID>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation <> "" Then _BuildXMLContainer.LogBuilder.Append("<Location>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation & "</Location>")
+                _BuildXMLContainer.LogBuilder.Append("<ContactInfo>")
+                _BuildXMLContainer.LogBuilder.Append("<Name>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactName_Required & "</Name>")
+                _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactPhoneNumber_Required & "</PhoneNumber>")
+                _BuildXMLContainer.LogBuilder.Append("</ContactInfo>")
+                _BuildXMLContainer.LogBuilder.Append("</PickupDetails>")
+                _BuildXMLContainer.LogBuilder.Append("</OnCallAir>")
             End If
 
             'UNW-E-8A4D8
             'Shipment-level COD
             If _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODOptionFlag = True Then
-                beb.LogBuilder.Append("<COD>")
+                _BuildXMLContainer.LogBuilder.Append("<COD>")
                 ' Both COD levels write CODCode 3. The level is given by where the element sits,
                 ' not by this value.
-                beb.LogBuilder.Append("<CODCode>3</CODCode>") 'Constant for shipment level COD as opposed to package level COD
+                _BuildXMLContainer.LogBuilder.Append("<CODCode>3</CODCode>") 'Constant for shipment level COD as opposed to package level COD
                 'UNW-IP-4F236
-                beb.LogBuilder.Append("<CODFundsCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODFundType & "</CODFundsCode>")
-                beb.LogBuilder.Append("<CODAmount>")
-                beb.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODCurrencyCode.ToString & "</CurrencyCode>")
-                beb.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODMonetaryValue & "</MonetaryValue>")
-                beb.LogBuilder.Append("</CODAmount>")
-                beb.LogBuilder.Append("</COD>")
+                _BuildXMLContainer.LogBuilder.Append("<CODFundsCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODFundType & "</CODFundsCode>")
+                _BuildXMLContainer.LogBuilder.Append("<CODAmount>")
+                _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODCurrencyCode.ToString & "</CurrencyCode>")
+                _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODMonetaryValue & "</MonetaryValue>")
+                _BuildXMLContainer.LogBuilder.Append("</CODAmount>")
+                _BuildXMLContainer.LogBuilder.Append("</COD>")
             End If
 
             'UNW-IP-9D0C4
@@ -1079,46 +1079,46 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode = _PReturnServiceContainer.ReturnServiceCodes.ElectronicReturnLabel Then
                 ' Written only for an electronic return label. ValidateEmailNotifications has
                 ' checked that the recipient and from addresses are present.
-                beb.LogBuilder.Append("<LabelDelivery>")
+                _BuildXMLContainer.LogBuilder.Append("<LabelDelivery>")
 
-                beb.LogBuilder.Append("<EMailMessage>")
-                beb.LogBuilder.Append("<EMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailAddress_Required & "</EMailAddress>") 'TR:31709
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress <> "" Then beb.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
-                beb.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromAddress_Required & "</FromEMailAddress>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName <> "" Then beb.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName & "</FromName>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo <> "" Then beb.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo & "</Memo>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject <> "" Then beb.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject & "</Subject>")
-                beb.LogBuilder.Append("</EMailMessage>")
+                _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
+                _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailAddress_Required & "</EMailAddress>") 'TR:31709
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromAddress_Required & "</FromEMailAddress>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName & "</FromName>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo & "</Memo>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject & "</Subject>")
+                _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
 
-                beb.LogBuilder.Append("</LabelDelivery>")
+                _BuildXMLContainer.LogBuilder.Append("</LabelDelivery>")
             End If
 
 
             If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVEmailNotificationFlag = True Then
-                beb.LogBuilder.Append("<Notification>")
-                beb.LogBuilder.Append("<NotificationCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode & "</NotificationCode>")
-                beb.LogBuilder.Append("<EMailMessage>")
+                _BuildXMLContainer.LogBuilder.Append("<Notification>")
+                _BuildXMLContainer.LogBuilder.Append("<NotificationCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode & "</NotificationCode>")
+                _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
 
                 ' Relies on ValidateEmailNotifications having reduced the list to at most 2 or 5
                 ' valid addresses joined by ";"; an empty list was already rejected.
                 Dim _EmailAddressesArray() As String = _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailAddresses_Required.Split(";"c)
                 For x As Integer = 0 To _EmailAddressesArray.Length - 1
-                    beb.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
+                    _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
                 Next
 
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress <> "" Then beb.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress <> "" Then beb.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress & "</FromEMailAddress>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName <> "" Then beb.LogBuilder.Append("<FromName>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName & "</FromName>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo <> "" Then beb.LogBuilder.Append("<Memo>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo & "</Memo>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject <> "" Then beb.LogBuilder.Append("<Subject>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject & "</Subject>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubjectCode <> _PQVEmailNotificationContainer.QVSubjectCodes.None Then beb.LogBuilder.Append("<SubjectCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.TranslateEmailSubjectCode & "</SubjectCode>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress & "</FromEMailAddress>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName & "</FromName>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo & "</Memo>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject & "</Subject>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubjectCode <> _PQVEmailNotificationContainer.QVSubjectCodes.None Then _BuildXMLContainer.LogBuilder.Append("<SubjectCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.TranslateEmailSubjectCode & "</SubjectCode>")
 
-                beb.LogBuilder.Append("</EMailMessage>")
-                beb.LogBuilder.Append("</Notification>")
+                _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
+                _BuildXMLContainer.LogBuilder.Append("</Notification>")
 
 
             End If
-            beb.LogBuilder.Append("</ShipmentServiceOptions>")
+            _BuildXMLContainer.LogBuilder.Append("</ShipmentServiceOptions>")
         End If
         'END OF SHIPMENTSERVICEOPTIONS
 
@@ -1136,91 +1136,91 @@ Friend Class UpsShipmentProcessor
 
             _Pkg = CType(_ShippingTransaction.GetPackageDetailFromShipment(p), Package)
 
-            beb.LogBuilder.Append("<Package>")
-            beb.LogBuilder.Append("<PackagingType>")
+            _BuildXMLContainer.LogBuilder.Append("<Package>")
+            _BuildXMLContainer.LogBuilder.Append("<PackagingType>")
             ' The packaging code is written as the package holds it; no translation is done here.
-            beb.LogBuilder.Append("<Code>" & _Pkg.packagecodes & "</Code>")
-            beb.LogBuilder.Append("</PackagingType>")
+            _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.packagecodes & "</Code>")
+            _BuildXMLContainer.LogBuilder.Append("</PackagingType>")
 
             'OPTIONAL PACKAGE DESCRIPTION
-            If _Pkg.Description <> "" Then beb.LogBuilder.Append("<Description>" & _Pkg.Description & "</Description>")
+            If _Pkg.Description <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _Pkg.Description & "</Description>")
             'conditionally required, only 1 dim is no dim, if 1 dim is present all dims required
             If _Pkg.DimensionHeight <> 0 OrElse _Pkg.DimensionLength <> 0 OrElse _Pkg.DimensionWidth <> 0 Then
 
                 ' The block is written when any one dimension is non-zero, and then all three are
                 ' written. A zero goes out as 0 rather than being left out.
-                beb.LogBuilder.Append("<Dimensions>")
+                _BuildXMLContainer.LogBuilder.Append("<Dimensions>")
 
-                beb.LogBuilder.Append("<UnitOfMeasurement>")
-                beb.LogBuilder.Append("<Code>")
+                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("<Code>")
 
                 ' Every unit other than INCHES is sent as CM.
                 If _Pkg.DimensionalUnitOfMeasure = Package.DimensionalUnitOfMeasures.INCHES Then
-                    beb.LogBuilder.Append("IN")
+                    _BuildXMLContainer.LogBuilder.Append("IN")
                 Else
-                    beb.LogBuilder.Append("CM")
+                    _BuildXMLContainer.LogBuilder.Append("CM")
                 End If
-                beb.LogBuilder.Append("</Code>")
-                beb.LogBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.LogBuilder.Append("</Code>")
+                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
 
-                beb.LogBuilder.Append("<Length>" & _Pkg.DimensionLength & "</Length>")
-                beb.LogBuilder.Append("<Width>" & _Pkg.DimensionWidth & "</Width>")
-                beb.LogBuilder.Append("<Height>" & _Pkg.DimensionHeight & "</Height>")
+                _BuildXMLContainer.LogBuilder.Append("<Length>" & _Pkg.DimensionLength & "</Length>")
+                _BuildXMLContainer.LogBuilder.Append("<Width>" & _Pkg.DimensionWidth & "</Width>")
+                _BuildXMLContainer.LogBuilder.Append("<Height>" & _Pkg.DimensionHeight & "</Height>")
 
-                beb.LogBuilder.Append("</Dimensions>")
+                _BuildXMLContainer.LogBuilder.Append("</Dimensions>")
             End If
 
-            beb.LogBuilder.Append("<PackageWeight>")
-            beb.LogBuilder.Append("<UnitOfMeasurement>")
+            _BuildXMLContainer.LogBuilder.Append("<PackageWeight>")
+            _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
 
             ' The weight unit is the enum name; Weight_Required is written with no test for zero.
-            beb.LogBuilder.Append("<Code>" & _Pkg.WeightUnitOfMeasure.ToString & "</Code>")
+            _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.WeightUnitOfMeasure.ToString & "</Code>")
 
 
-            beb.LogBuilder.Append("</UnitOfMeasurement>")
-            beb.LogBuilder.Append("<Weight>" & _Pkg.Weight_Required & "</Weight>")
-            beb.LogBuilder.Append("</PackageWeight>")
+            _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+            _BuildXMLContainer.LogBuilder.Append("<Weight>" & _Pkg.Weight_Required & "</Weight>")
+            _BuildXMLContainer.LogBuilder.Append("</PackageWeight>")
 
             'OPTIONAL
             If _Pkg.OverSizeIndicator = Package.OverSizeIndicators.LargePackage Then
                 ' Only the LargePackage value sends the indicator; every other oversize value
                 ' sends nothing.
-                beb.LogBuilder.Append("<LargePackageIndicator />")
+                _BuildXMLContainer.LogBuilder.Append("<LargePackageIndicator />")
             End If
 
 
             If _Pkg.ReferenceField1.ReferenceNumberValue <> "" Then
 
-                beb.LogBuilder.Append("<ReferenceNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
                 ' ReferenceValueToBarCode holds a single field, so at most one of the four
                 ' reference numbers (two shipment, two package) gets the bar code indicator. None
                 ' does when there is no return service.
                 If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.PackageReferenceField1 Then
-                    beb.LogBuilder.Append("<BarCodeIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
                 End If
                 If _Pkg.ReferenceField1.ReferenceNumberCode <> "" Then
-                    beb.LogBuilder.Append("<Code>" & _Pkg.ReferenceField1.ReferenceNumberCode & "</Code>")
+                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.ReferenceField1.ReferenceNumberCode & "</Code>")
                 End If
-                beb.LogBuilder.Append("<Value>" & _Pkg.ReferenceField1.ReferenceNumberValue & "</Value>")
-                beb.LogBuilder.Append("</ReferenceNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<Value>" & _Pkg.ReferenceField1.ReferenceNumberValue & "</Value>")
+                _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
 
             End If
 
             If _Pkg.ReferenceField2.ReferenceNumberValue <> "" Then
-                beb.LogBuilder.Append("<ReferenceNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
                 If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.PackageReferenceField2 Then
-                    beb.LogBuilder.Append("<BarCodeIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
                 End If
                 If _Pkg.ReferenceField2.ReferenceNumberCode <> "" Then
-                    beb.LogBuilder.Append("<Code>" & _Pkg.ReferenceField2.ReferenceNumberCode & "</Code>")
+                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.ReferenceField2.ReferenceNumberCode & "</Code>")
                 End If
-                beb.LogBuilder.Append("<Value>" & _Pkg.ReferenceField2.ReferenceNumberValue & "</Value>")
-                beb.LogBuilder.Append("</ReferenceNumber>")
+                _BuildXMLContainer.LogBuilder.Append("<Value>" & _Pkg.ReferenceField2.ReferenceNumberValue & "</Value>")
+                _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
             End If
 
             'OPTIONAL FIELD CHECKED
             If _Pkg.AdditionalHandlingRequiredFlag = True Then
-                beb.LogBuilder.Append("<AdditionalHandling/>")
+                _BuildXMLContainer.LogBuilder.Append("<AdditionalHandling/>")
             End If
 
             'PACKAGE SERVICE OPTIONS (NODE 4)
@@ -1228,71 +1228,71 @@ Friend Class UpsShipmentProcessor
                 ' Keep this condition in step with the blocks inside. If a block is added without
                 ' its flag here, its element is never written. If a flag is added without a block,
                 ' an empty PackageServiceOptions element is sent.
-                beb.LogBuilder.Append("<PackageServiceOptions>")
+                _BuildXMLContainer.LogBuilder.Append("<PackageServiceOptions>")
                 'DELIVERY CONFIRMATION
                 If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption <> _PDeliveryConfirmationContainer.DeliveryConfirmationOptions.None Then
-                    beb.LogBuilder.Append("<DeliveryConfirmation>")
-                    beb.LogBuilder.Append("<DCISType>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption & "</DCISType>")
-                    If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber <> "" Then beb.LogBuilder.Append("<DCISNumber>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber & "</DCISNumber>")
-                    beb.LogBuilder.Append("</DeliveryConfirmation>")
+                    _BuildXMLContainer.LogBuilder.Append("<DeliveryConfirmation>")
+                    _BuildXMLContainer.LogBuilder.Append("<DCISType>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption & "</DCISType>")
+                    If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<DCISNumber>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber & "</DCISNumber>")
+                    _BuildXMLContainer.LogBuilder.Append("</DeliveryConfirmation>")
                 End If
                 'INSURED VALUE ( 0 = NO INSURED VALUE )
                 If _Pkg.ServiceOptions.InsuredMonetaryValue <> 0 Then
-                    beb.LogBuilder.Append("<InsuredValue>")
-                    beb.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.InsuredMonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
-                    beb.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.InsuredMonetaryValue & "</MonetaryValue>")
-                    beb.LogBuilder.Append("</InsuredValue>")
+                    _BuildXMLContainer.LogBuilder.Append("<InsuredValue>")
+                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.InsuredMonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.InsuredMonetaryValue & "</MonetaryValue>")
+                    _BuildXMLContainer.LogBuilder.Append("</InsuredValue>")
                 End If
 
                 'PACKAGE-LEVEL COD
                 If _Pkg.ServiceOptions.CODInformation.CODOptionFlag = True Then
-                    beb.LogBuilder.Append("<COD>")
+                    _BuildXMLContainer.LogBuilder.Append("<COD>")
                     ' The same constant 3 is written for the shipment-level COD in
                     ' ShipmentServiceOptions.
-                    beb.LogBuilder.Append("<CODCode>3</CODCode>")  'Package-level cod
-                    beb.LogBuilder.Append("<CODFundsCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<CODCode>3</CODCode>")  'Package-level cod
+                    _BuildXMLContainer.LogBuilder.Append("<CODFundsCode>")
 
                     ' Check is sent as 0 and every other fund type as 8.
                     If _Pkg.ServiceOptions.CODInformation.CODFundType_Required = _PPackageCODContainer.CODFundTypes.Check Then
-                        beb.LogBuilder.Append("0")
+                        _BuildXMLContainer.LogBuilder.Append("0")
                     Else
-                        beb.LogBuilder.Append("8")
+                        _BuildXMLContainer.LogBuilder.Append("8")
                     End If
 
 
-                    beb.LogBuilder.Append("</CODFundsCode>")
+                    _BuildXMLContainer.LogBuilder.Append("</CODFundsCode>")
 
-                    beb.LogBuilder.Append("<CODAmount>")
+                    _BuildXMLContainer.LogBuilder.Append("<CODAmount>")
 
-                    beb.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.CODInformation.CODCurrencyCode_Required.ToString & "</CurrencyCode>")
-                    beb.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.CODInformation.CODMonetaryValue_Required & "</MonetaryValue>")
+                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.CODInformation.CODCurrencyCode_Required.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.CODInformation.CODMonetaryValue_Required & "</MonetaryValue>")
 
-                    beb.LogBuilder.Append("</CODAmount>")
+                    _BuildXMLContainer.LogBuilder.Append("</CODAmount>")
 
-                    beb.LogBuilder.Append("</COD>")
+                    _BuildXMLContainer.LogBuilder.Append("</COD>")
                 End If
 
 
                 'VERBAL CONFIRMATION
                 If _Pkg.ServiceOptions.VerbalConfirmation.VerbalConfirmationFlag = True Then
-                    beb.LogBuilder.Append("<VerbalConfirmation>")
+                    _BuildXMLContainer.LogBuilder.Append("<VerbalConfirmation>")
                     ' ContactInfo is written only when a name or a phone number is present, and
                     ' each child only when its own value is non-empty. An empty VerbalConfirmation
                     ' element is sent when neither is set.
                     If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" OrElse _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then
-                        beb.LogBuilder.Append("<ContactInfo>")
-                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" Then beb.LogBuilder.Append("<Name>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactName & "</Name>")
+                        _BuildXMLContainer.LogBuilder.Append("<ContactInfo>")
+                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" Then _BuildXMLContainer.LogBuilder.Append("<Name>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactName & "</Name>")
                         'OPTIONAL FIELD
                         'CHECKED
-                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then beb.LogBuilder.Append("<PhoneNumber>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber & "</PhoneNumber>")
-                        beb.LogBuilder.Append("</ContactInfo>")
+                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber & "</PhoneNumber>")
+                        _BuildXMLContainer.LogBuilder.Append("</ContactInfo>")
                     End If
-                    beb.LogBuilder.Append("</VerbalConfirmation>")
+                    _BuildXMLContainer.LogBuilder.Append("</VerbalConfirmation>")
                 End If
                 '
                 'OPTIONAL PACKAGE-SERVICESERVICEOPTION (SHIPPER RELEASE)
                 If _Pkg.ServiceOptions.ShipperReleaseFlag = True Then
-                    beb.LogBuilder.Append("<ShipperReleaseIndicator/>")
+                    _BuildXMLContainer.LogBuilder.Append("<ShipperReleaseIndicator/>")
                 End If
 
                 'UNW 9C980
@@ -1301,9 +1301,9 @@ Friend Class UpsShipmentProcessor
                     ' The receiver notification is a transaction setting, but it is written inside
                     ' each package. ValidateReturnServiceInformation limits return shipments to
                     ' one package, so it appears once.
-                    beb.LogBuilder.Append("<Notification>")
-                    beb.LogBuilder.Append("<NotificationCode>3</NotificationCode>") 'hard code based on disclaimer
-                    beb.LogBuilder.Append("<EMailMessage>")
+                    _BuildXMLContainer.LogBuilder.Append("<Notification>")
+                    _BuildXMLContainer.LogBuilder.Append("<NotificationCode>3</NotificationCode>") 'hard code based on disclaimer
+                    _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
                     'UNW-z57F62
                     'EMAIL ADDRESSES
                     Dim _EmailAddressesArray() As String = _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailAddresses_Required.Split(";"c)
@@ -1311,210 +1311,210 @@ Friend Class UpsShipmentProcessor
                     ' 2 valid addresses joined by ";", so no empty or malformed entries reach this
                     ' loop.
                     For x As Integer = 0 To _EmailAddressesArray.Length - 1
-                        beb.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
+                        _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
                     Next
 
 
                     'UNW-93084
                     'UNDELIVERABLE EMAIL ADDRESS
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress <> "" Then beb.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
 
                     'UNW-IP-36F72
                     'FROM EMAIL ADDRESS
-                    beb.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromAddress_Required & "</FromEMailAddress>")
+                    _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromAddress_Required & "</FromEMailAddress>")
 
                     'UNW-IP-9A7D5
                     'FROM NAME
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName <> "" Then beb.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName & "</FromName>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName & "</FromName>")
                     'UNW-9CC91
                     'MEMO
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo <> "" Then beb.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo & "</Memo>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo & "</Memo>")
                     'UNW-IP-5BB10
                     'SUBJECT
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject <> "" Then beb.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject & "</Subject>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject & "</Subject>")
 
-                    beb.LogBuilder.Append("</EMailMessage>")
-                    beb.LogBuilder.Append("</Notification>")
+                    _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
+                    _BuildXMLContainer.LogBuilder.Append("</Notification>")
                 End If
 
-                beb.LogBuilder.Append("</PackageServiceOptions>")
+                _BuildXMLContainer.LogBuilder.Append("</PackageServiceOptions>")
             End If
 
-            beb.LogBuilder.Append("</Package>")
+            _BuildXMLContainer.LogBuilder.Append("</Package>")
         Next p
 
 
-        beb.LogBuilder.Append("</Shipment>")
-        beb.LogBuilder.Append("</ShipmentConfirmRequest>")
+        _BuildXMLContainer.LogBuilder.Append("</Shipment>")
+        _BuildXMLContainer.LogBuilder.Append("</ShipmentConfirmRequest>")
 
     End Sub
 
 
     'SHIP CONFIRM
-    Private Sub BuildShipConfirmErrorObject(ByVal beb As ResponseBase, ByRef scr As ShipConfirmResponse)
+    Private Sub BuildShipConfirmErrorObject(ByVal _BuildXMLContainer As ResponseBase, ByRef _ShipConfirmResponse As ShipConfirmResponse)
 
-        ' A new object is created because scr may be Nothing when validation failed before the
-        ' confirm was sent.
-        scr = New ShipConfirmResponse
+        ' A new object is created because _ShipConfirmResponse may be Nothing when validation
+        ' failed before the confirm was sent.
+        _ShipConfirmResponse = New ShipConfirmResponse
 
-        scr._transactionErrorMessage = beb.TransactionErrorMessage
-        scr._transactionErrorCode = beb.TransactionErrorCode
-        scr._transactionSuccessful = False
+        _ShipConfirmResponse._transactionErrorMessage = _BuildXMLContainer.TransactionErrorMessage
+        _ShipConfirmResponse._transactionErrorCode = _BuildXMLContainer.TransactionErrorCode
+        _ShipConfirmResponse._transactionSuccessful = False
 
     End Sub
 
     'VOID
-    Private Sub BuildVoidErrorObject(ByVal beb As ResponseBase, ByRef _VoidResponse As VoidResponse)
+    Private Sub BuildVoidErrorObject(ByVal _BuildXMLContainer As ResponseBase, ByRef _VoidResponse As VoidResponse)
 
         ' Replaces the caller's object, so only the message, code and failure flag are kept.
         _VoidResponse = New VoidResponse
-        _VoidResponse._Error = beb.TransactionErrorMessage
-        _VoidResponse._ErrorCode = beb.TransactionErrorCode
+        _VoidResponse._Error = _BuildXMLContainer.TransactionErrorMessage
+        _VoidResponse._ErrorCode = _BuildXMLContainer.TransactionErrorCode
         _VoidResponse._TransactionSuccess = False
 
     End Sub
 
     'SHIP ACCEPT
-    Friend Function ProcessShipAccept(ByVal _AccessRequestServiceSettings As UPSLicenseCredentials, ByVal scr As ShipConfirmResponse, ByVal _DLL As LicenseChecker, ByVal _UseTestServers As Boolean) As ShipmentResponse
+    Friend Function ProcessShipAccept(ByVal _AccessRequestServiceSettings As UPSLicenseCredentials, ByVal _ShipConfirmResponse As ShipConfirmResponse, ByVal _DLL As LicenseChecker, ByVal _UseTestServers As Boolean) As ShipmentResponse
         'This function is called when the application wants to ship the package using the recently generated digest value
 
         Dim _ShipmentResponse As ShipmentResponse
         ' A fresh ResponseBase per call keeps request text and errors from earlier calls out of
         ' this one.
-        Dim beb As New ResponseBase
+        Dim _BuildXMLContainer As New ResponseBase
 
         'check to see if the end user unlocked the dll
         _DLL.LockController()
 
-        'validates we have a scr class sent from client side
-        If IsNothing(scr) Then
-            ' Checked first, so every later branch can read scr without a null test.
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INVALID SHIP CONFIRM RESPONSE OBJECT"
+        'validates we have a _ShipConfirmResponse class sent from client side
+        If IsNothing(_ShipConfirmResponse) Then
+            ' Checked first, so every later branch can read _ShipConfirmResponse without a null test.
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INVALID SHIP CONFIRM RESPONSE OBJECT"
 
             'makes sure we are not processing a failed ship confirm response
-        ElseIf scr.TransactionSuccessful = False Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "SHIP CONFIRM RESPONSE TRANSACTION WAS NOT SUCCESSFUL"
+        ElseIf _ShipConfirmResponse.TransactionSuccessful = False Then
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "SHIP CONFIRM RESPONSE TRANSACTION WAS NOT SUCCESSFUL"
 
             'a test ship confirm response can only be accepted by the test servers
-        ElseIf scr._confirmationFlag = True AndAlso _UseTestServers = False Then
+        ElseIf _ShipConfirmResponse._confirmationFlag = True AndAlso _UseTestServers = False Then
             ' A confirm produced by the test servers carries a digest the production accept URL
             ' will not be sent. Only this direction is checked here: test confirm with production
             ' accept.
-            beb.IsError = True
-            beb.TransactionErrorMessage = "SHIP CONFIRM TEST RESPONSE CAN ONLY BE PROCESSED BY SHIP ACCEPT TEST REQUEST FUNCTION"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "SHIP CONFIRM TEST RESPONSE CAN ONLY BE PROCESSED BY SHIP ACCEPT TEST REQUEST FUNCTION"
 
 
             'VARIOUS CHECKS
-        ElseIf _AccessRequestServiceSettings.Validate(beb.TransactionErrorMessage) = False Then
-            beb.IsError = True
-        ElseIf ShippingUtilities.Config.ValidateAllProperties(beb.TransactionErrorMessage) = False Then
-            beb.IsError = True
+        ElseIf _AccessRequestServiceSettings.Validate(_BuildXMLContainer.TransactionErrorMessage) = False Then
+            _BuildXMLContainer.IsError = True
+        ElseIf ShippingUtilities.Config.ValidateAllProperties(_BuildXMLContainer.TransactionErrorMessage) = False Then
+            _BuildXMLContainer.IsError = True
         ElseIf _DLL.IsDLLUnlocked = False Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "DLL HAS NOT BEEN UNLOCKED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "DLL HAS NOT BEEN UNLOCKED"
 
         Else
             'The transaction is valid and approved, now build the XML shipment code
             _ShipmentResponse = New ShipmentResponse
 
             ' Reached only after all checks passed, so the digest comes from a successful confirm.
-            BuildAccessRequestServiceXMLForShipment(_AccessRequestServiceSettings, beb, scr)
+            BuildAccessRequestServiceXMLForShipment(_AccessRequestServiceSettings, _BuildXMLContainer, _ShipConfirmResponse)
 
             If _UseTestServers = True Then
-                ShippingUtilities.PostUpsRequest(beb, _ShipAcceptURLTest)
+                ShippingUtilities.PostUpsRequest(_BuildXMLContainer, _ShipAcceptURLTest)
             Else
-                ShippingUtilities.PostUpsRequest(beb, _ShipAcceptURL)
+                ShippingUtilities.PostUpsRequest(_BuildXMLContainer, _ShipAcceptURL)
             End If
 
             ' The reply is parsed for a success status first. BuildAcceptResponseObject returns at
             ' once if that parse set an error.
-            GenericParseAcceptXML(beb)
+            GenericParseAcceptXML(_BuildXMLContainer)
             'Build the results object to return the shipping documents and values of how much things cost
-            BuildAcceptResponseObject(beb, _ShipmentResponse)
+            BuildAcceptResponseObject(_BuildXMLContainer, _ShipmentResponse)
 
         End If
 
-        If beb.IsError = False Then
+        If _BuildXMLContainer.IsError = False Then
             _ShipmentResponse._transactionSuccessful = True
         Else
             ' BuildAcceptErrorObject creates a new ShipmentResponse, so any charges or package
             ' results parsed before the error are dropped and only the message and code remain.
-            BuildAcceptErrorObject(beb, _ShipmentResponse)
+            BuildAcceptErrorObject(_BuildXMLContainer, _ShipmentResponse)
         End If
 
         'Prepare the response to the application that called us
-        _ShipmentResponse._requestXmlDoc = beb.LogBuilder.ToString
-        _ShipmentResponse._responseXmlDoc = beb.XMLResponse.OuterXml
+        _ShipmentResponse._requestXmlDoc = _BuildXMLContainer.LogBuilder.ToString
+        _ShipmentResponse._responseXmlDoc = _BuildXMLContainer.XMLResponse.OuterXml
 
         Return _ShipmentResponse
 
     End Function
 
     'ACCEPT
-    Private Sub BuildAcceptErrorObject(ByVal beb As ResponseBase, ByRef _ShipmentResponse As ShipmentResponse)
+    Private Sub BuildAcceptErrorObject(ByVal _BuildXMLContainer As ResponseBase, ByRef _ShipmentResponse As ShipmentResponse)
 
         _ShipmentResponse = New ShipmentResponse
 
-        _ShipmentResponse._transactionErrorMessage = beb.TransactionErrorMessage
-        _ShipmentResponse._transactionErrorCode = beb.TransactionErrorCode
+        _ShipmentResponse._transactionErrorMessage = _BuildXMLContainer.TransactionErrorMessage
+        _ShipmentResponse._transactionErrorCode = _BuildXMLContainer.TransactionErrorCode
         _ShipmentResponse._transactionSuccessful = False
 
     End Sub
 
     'ACCEPT
     'Builds the response object
-    Private Sub BuildAcceptResponseObject(ByVal beb As ResponseBase, ByVal _ShipmentResponse As ShipmentResponse)
+    Private Sub BuildAcceptResponseObject(ByVal _BuildXMLContainer As ResponseBase, ByVal _ShipmentResponse As ShipmentResponse)
         'Only build if we have no errors to date
-        If beb.IsError = True Then
+        If _BuildXMLContainer.IsError = True Then
             ' Reply fields are read only from a successful accept. On error the caller gets the
             ' error object instead.
             Exit Sub
         End If
 
         'MONETARY  VALUES
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/MonetaryValue").Count <> 0 Then
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/MonetaryValue").Count <> 0 Then
             ' Every field is optional and read only when its node exists. Decimal fields are
             ' converted with CType, which throws if the node text is not a number.
-            _ShipmentResponse._transportationCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/MonetaryValue").InnerText, Decimal)
+            _ShipmentResponse._transportationCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/CurrencyCode").Count <> 0 Then
-            _ShipmentResponse._transportationChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/CurrencyCode").Count <> 0 Then
+            _ShipmentResponse._transportationChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TransportationCharges/CurrencyCode").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
-            _ShipmentResponse._serviceOptionCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
+            _ShipmentResponse._serviceOptionCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
-            _ShipmentResponse._serviceOptionChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
+            _ShipmentResponse._serviceOptionChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/MonetaryValue").Count <> 0 Then
-            _ShipmentResponse._totalShipmentCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/MonetaryValue").Count <> 0 Then
+            _ShipmentResponse._totalShipmentCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/CurrencyCode").Count <> 0 Then
-            _ShipmentResponse._totalShipmentChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/CurrencyCode").Count <> 0 Then
+            _ShipmentResponse._totalShipmentChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentCharges/TotalCharges/CurrencyCode").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/Weight").Count <> 0 Then
-            _ShipmentResponse._billingWeight = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/Weight").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/Weight").Count <> 0 Then
+            _ShipmentResponse._billingWeight = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/Weight").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/UnitOfMeasurement/Code").Count <> 0 Then
-            _ShipmentResponse._billingWeightUnit = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/UnitOfMeasurement/Code").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/UnitOfMeasurement/Code").Count <> 0 Then
+            _ShipmentResponse._billingWeightUnit = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/BillingWeight/UnitOfMeasurement/Code").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentIdentificationNumber").Count <> 0 Then
-            _ShipmentResponse._shipmentIdentificationNumber = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentIdentificationNumber").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ShipmentIdentificationNumber").Count <> 0 Then
+            _ShipmentResponse._shipmentIdentificationNumber = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ShipmentIdentificationNumber").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/PickupRequestNumber").Count <> 0 Then
-            _ShipmentResponse._pickupRequestNumber = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/PickupRequestNumber").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/PickupRequestNumber").Count <> 0 Then
+            _ShipmentResponse._pickupRequestNumber = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/PickupRequestNumber").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").Count <> 0 Then
-            _ShipmentResponse._negotiatedRatesCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").Count <> 0 Then
+            _ShipmentResponse._negotiatedRatesCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").Count <> 0 Then
-            _ShipmentResponse._negotiatedRatesCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").Count <> 0 Then
+            _ShipmentResponse._negotiatedRatesCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").InnerText
         End If
 
         'PACKAGE RESULTS
-        Dim _ShipmentResultNodeList As XmlNodeList = beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/PackageResults")
+        Dim _ShipmentResultNodeList As XmlNodeList = _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/PackageResults")
         If _ShipmentResultNodeList.Count <> 0 Then
             ' The array is sized only when results exist. With no PackageResults nodes it keeps
             ' its previous value and the loop below does not run.
@@ -1522,60 +1522,60 @@ Friend Class UpsShipmentProcessor
         End If
 
         For i As Integer = 0 To _ShipmentResultNodeList.Count - 1
-            Dim labelimagebase64 As XmlNode = _ShipmentResultNodeList.Item(i)
+            Dim packageResultNode As XmlNode = _ShipmentResultNodeList.Item(i)
             Dim _PackageResult As New PackageResult
 
             ' Paths starting with "./" are relative to the current PackageResults node, so each
             ' package reads only its own values.
-            If labelimagebase64.SelectNodes("./TrackingNumber").Count <> 0 Then
-                _PackageResult.TrackingNumber = CType(labelimagebase64.SelectSingleNode("./TrackingNumber").InnerText, String)
+            If packageResultNode.SelectNodes("./TrackingNumber").Count <> 0 Then
+                _PackageResult.TrackingNumber = packageResultNode.SelectSingleNode("./TrackingNumber").InnerText
             End If
-            If labelimagebase64.SelectNodes("./ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
-                _PackageResult.ServiceOptionsChargesMonetaryValue = CType(labelimagebase64.SelectSingleNode("./ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
+            If packageResultNode.SelectNodes("./ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
+                _PackageResult.ServiceOptionsChargesMonetaryValue = CType(packageResultNode.SelectSingleNode("./ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
             End If
-            If labelimagebase64.SelectNodes("./ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
-                _PackageResult.ServiceOptionsChargesCurrencyCode = CType(labelimagebase64.SelectSingleNode("./ServiceOptionsCharges/CurrencyCode").InnerText, String)
+            If packageResultNode.SelectNodes("./ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
+                _PackageResult.ServiceOptionsChargesCurrencyCode = packageResultNode.SelectSingleNode("./ServiceOptionsCharges/CurrencyCode").InnerText
             End If
-            If labelimagebase64.SelectNodes("./LabelImage/LabelImageFormat/Code").Count <> 0 Then
-                _PackageResult.GraphicImageFormatCode = CType(labelimagebase64.SelectSingleNode("./LabelImage/LabelImageFormat/Code").InnerText.Trim.ToUpper, String)
+            If packageResultNode.SelectNodes("./LabelImage/LabelImageFormat/Code").Count <> 0 Then
+                _PackageResult.GraphicImageFormatCode = packageResultNode.SelectSingleNode("./LabelImage/LabelImageFormat/Code").InnerText.Trim.ToUpper
 
             End If
-            If labelimagebase64.SelectNodes("./LabelImage/LabelImageFormat/Description").Count <> 0 Then
-                _PackageResult.GraphicImageFormatDescription = CType(labelimagebase64.SelectSingleNode("./LabelImage/LabelImageFormat/Description").InnerText.Trim.ToUpper, String)
+            If packageResultNode.SelectNodes("./LabelImage/LabelImageFormat/Description").Count <> 0 Then
+                _PackageResult.GraphicImageFormatDescription = packageResultNode.SelectSingleNode("./LabelImage/LabelImageFormat/Description").InnerText.Trim.ToUpper
             End If
-            If labelimagebase64.SelectNodes("./LabelImage/GraphicImage").Count <> 0 Then
+            If packageResultNode.SelectNodes("./LabelImage/GraphicImage").Count <> 0 Then
                 ' GIF data is decoded into an Image object. Every other format is turned into text
                 ' as described in the comment below.
                 If _PackageResult.LabelFormat = "GIF" Then
 
 
-                    _PackageResult.GraphicImageGIF = Drawing.Image.FromStream(New IO.MemoryStream(Convert.FromBase64String(labelimagebase64.SelectSingleNode("./LabelImage/GraphicImage").InnerText)))
+                    _PackageResult.GraphicImageGIF = Drawing.Image.FromStream(New IO.MemoryStream(Convert.FromBase64String(packageResultNode.SelectSingleNode("./LabelImage/GraphicImage").InnerText)))
                     _PackageResult.GraphicImageIsGIF = True
 
                 Else
                     'Decode the string from base64Binary: if the labels are EPL or ZPL, ASCII will read correctly.  If they are GIF, however, 
                     'bit pattern translation gets messed up if ASCII is used, so GIF labels are decoded into an image above
-                    _PackageResult.GraphicImage = System.Text.Encoding.ASCII.GetString(Convert.FromBase64String(labelimagebase64.SelectSingleNode("./LabelImage/GraphicImage").InnerText))
+                    _PackageResult.GraphicImage = System.Text.Encoding.ASCII.GetString(Convert.FromBase64String(packageResultNode.SelectSingleNode("./LabelImage/GraphicImage").InnerText))
                 End If
 
             End If
             'INTERNATIONAL SIGNATURE
-            If labelimagebase64.SelectNodes("./LabelImage/InternationalSignatureGraphicImage").Count <> 0 Then
+            If packageResultNode.SelectNodes("./LabelImage/InternationalSignatureGraphicImage").Count <> 0 Then
                 ' The international signature is kept on the shipment, not on the package, so with
                 ' several packages the last one that carries it wins.
-                _ShipmentResponse._internationalShippingNotice = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(labelimagebase64.SelectSingleNode("./LabelImage/InternationalSignatureGraphicImage").InnerText))
+                _ShipmentResponse._internationalShippingNotice = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(packageResultNode.SelectSingleNode("./LabelImage/InternationalSignatureGraphicImage").InnerText))
             End If
             'HTML
-            If labelimagebase64.SelectNodes("./LabelImage/HTMLImage").Count <> 0 Then
-                _PackageResult.HTMLImage = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(labelimagebase64.SelectSingleNode("./LabelImage/HTMLImage").InnerText))
+            If packageResultNode.SelectNodes("./LabelImage/HTMLImage").Count <> 0 Then
+                _PackageResult.HTMLImage = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(packageResultNode.SelectSingleNode("./LabelImage/HTMLImage").InnerText))
             End If
 
-            If labelimagebase64.SelectNodes("./Receipt/Image/GraphicImage").Count <> 0 Then
-                _PackageResult.Receipt = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(labelimagebase64.SelectSingleNode("./Receipt/Image/GraphicImage").InnerText))
+            If packageResultNode.SelectNodes("./Receipt/Image/GraphicImage").Count <> 0 Then
+                _PackageResult.Receipt = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(packageResultNode.SelectSingleNode("./Receipt/Image/GraphicImage").InnerText))
             End If
 
-            If labelimagebase64.SelectNodes("./Receipt/Image/ImageFormat/Code").Count <> 0 Then
-                _PackageResult.ReceiptImageFormatCode = CType(labelimagebase64.SelectSingleNode("./Receipt/Image/ImageFormat/Code").InnerText, String)
+            If packageResultNode.SelectNodes("./Receipt/Image/ImageFormat/Code").Count <> 0 Then
+                _PackageResult.ReceiptImageFormatCode = packageResultNode.SelectSingleNode("./Receipt/Image/ImageFormat/Code").InnerText
             End If
 
             _ShipmentResponse._packageResults(i) = _PackageResult
@@ -1583,34 +1583,34 @@ Friend Class UpsShipmentProcessor
         Next
 
         'CONTROL LOG RECEIPT
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/GraphicImage").Count <> 0 Then
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/GraphicImage").Count <> 0 Then
             ' The format code is read only when the image itself is present; it is trimmed and
             ' upper-cased like the label format codes.
-            _ShipmentResponse._highValueReportData = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/GraphicImage").InnerText))
+            _ShipmentResponse._highValueReportData = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/GraphicImage").InnerText))
 
-            If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/ImageFormat/Code").Count <> 0 Then
-                _ShipmentResponse._highValueReportFormat = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/ImageFormat/Code").InnerText.Trim.ToUpper, String)
+            If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/ImageFormat/Code").Count <> 0 Then
+                _ShipmentResponse._highValueReportFormat = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/ControlLogReceipt/ImageFormat/Code").InnerText.Trim.ToUpper
             End If
         End If
 
 
         'INTERNATIONAL SHIPMENT RECEIPT
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/Form/Image/GraphicImage").Count <> 0 Then
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/Form/Image/GraphicImage").Count <> 0 Then
             ' The international form is kept as raw bytes, unlike the other documents, which are
             ' decoded into UTF-8 text.
-            _ShipmentResponse._internationalDocumentData = Convert.FromBase64String(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/Form/Image/GraphicImage").InnerText)
+            _ShipmentResponse._internationalDocumentData = Convert.FromBase64String(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/Form/Image/GraphicImage").InnerText)
         End If
 
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/Form/Image/ImageFormat/Code").Count <> 0 Then
-            _ShipmentResponse._internationalDocumentFormat = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/Form/Image/ImageFormat/Code").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/Form/Image/ImageFormat/Code").Count <> 0 Then
+            _ShipmentResponse._internationalDocumentFormat = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/Form/Image/ImageFormat/Code").InnerText
         End If
 
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/GraphicImage").Count <> 0 Then
-            _ShipmentResponse._codTurnInPageData = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/GraphicImage").InnerText))
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/GraphicImage").Count <> 0 Then
+            _ShipmentResponse._codTurnInPageData = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/GraphicImage").InnerText))
         End If
 
-        If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/ImageFormat/Code").Count <> 0 Then
-            _ShipmentResponse._codTurnInPageFormat = CType(beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/ImageFormat/Code").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/ImageFormat/Code").Count <> 0 Then
+            _ShipmentResponse._codTurnInPageFormat = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/ShipmentResults/CODTurnInPage/Image/ImageFormat/Code").InnerText
         End If
 
     End Sub
@@ -1762,9 +1762,9 @@ Friend Class UpsShipmentProcessor
     Friend Function ProcessShipConfirm(ByVal _ShippingTransaction As ShippingTransaction, ByVal _AccessRequestServiceSettings As UPSLicenseCredentials, ByVal _DLL As LicenseChecker, ByVal _UseTestServers As Boolean) As ShipConfirmResponse
         'This function is called when the application wants to confirm the shipment and receive a digest value for the ship accept
 
-        Dim scr As ShipConfirmResponse
+        Dim _ShipConfirmResponse As ShipConfirmResponse
         Dim ValidatedServiceCode As String
-        Dim beb As New ResponseBase
+        Dim _BuildXMLContainer As New ResponseBase
 
         ValidatedServiceCode = ""
 
@@ -1777,82 +1777,83 @@ Friend Class UpsShipmentProcessor
         ' ValidateReturnServiceInformation reads package 0, which is safe only because the package
         ' count check comes first.
         If IsNothing(_ShippingTransaction) Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INVALID SHIPPING TRANSACTION"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INVALID SHIPPING TRANSACTION"
 
         ElseIf _ShippingTransaction.LabelFormat = UPSShippingService.LabelFormats.GIF AndAlso _ShippingTransaction.HTTPUserAgent = "" Then
-            beb.IsError = True
+            _BuildXMLContainer.IsError = True
             ' GIF labels need the user agent that BuildShipConfirmXML writes into
             ' LabelSpecification.
-            beb.TransactionErrorMessage = "HTTP USER AGENT IS REQUIRED FOR LABEL PRINT METHOD GIF (EX. Mozilla/5.0)"
+            _BuildXMLContainer.TransactionErrorMessage = "HTTP USER AGENT IS REQUIRED FOR LABEL PRINT METHOD GIF (EX. Mozilla/5.0)"
 
         ElseIf _ShippingTransaction.GetTotalPackageCountInShipment = 0 Then
-            beb.IsError = True
+            _BuildXMLContainer.IsError = True
             ' Rejecting an empty shipment here keeps the package loops and the read of package 0
             ' in ValidateReturnServiceInformation safe.
-            beb.TransactionErrorMessage = "NO PACKAGES TO SHIP"
+            _BuildXMLContainer.TransactionErrorMessage = "NO PACKAGES TO SHIP"
 
         ElseIf GetShippingServiceCode(_ShippingTransaction, ValidatedServiceCode, _ShippingTransaction.Service) = False Then
-            beb.IsError = True
+            _BuildXMLContainer.IsError = True
             ' GetShippingServiceCode fills ValidatedServiceCode through ByRef; it stays "" when
             ' this branch is taken.
-            beb.TransactionErrorMessage = "INVALID SERVICE"
+            _BuildXMLContainer.TransactionErrorMessage = "INVALID SERVICE"
 
-        ElseIf ValidateCreditCardInformation(_ShippingTransaction, beb) = True OrElse ValidateReturnServiceInformation(_ShippingTransaction, beb) = True OrElse ValidateEmailNotifications(_ShippingTransaction, beb) = True OrElse ValidateInternationalForms(_ShippingTransaction, beb) = True OrElse ValidateOnCallAirInformation(_ShippingTransaction, beb) = True Then
+        ElseIf ValidateCreditCardInformation(_ShippingTransaction, _BuildXMLContainer) = True OrElse ValidateReturnServiceInformation(_ShippingTransaction, _BuildXMLContainer) = True OrElse ValidateEmailNotifications(_ShippingTransaction, _BuildXMLContainer) = True OrElse ValidateInternationalForms(_ShippingTransaction, _BuildXMLContainer) = True OrElse ValidateOnCallAirInformation(_ShippingTransaction, _BuildXMLContainer) = True Then
             'the validators have already set the error message
 
             'VARIOUS CHECKS
-        ElseIf _AccessRequestServiceSettings.Validate(beb.TransactionErrorMessage) = False Then
+        ElseIf _AccessRequestServiceSettings.Validate(_BuildXMLContainer.TransactionErrorMessage) = False Then
             ' Credential and configuration checks come after the shipment data validators, so data
             ' errors are reported first.
-            beb.IsError = True
-        ElseIf ShippingUtilities.Config.ValidateAllProperties(beb.TransactionErrorMessage) = False Then
-            beb.IsError = True
+            _BuildXMLContainer.IsError = True
+        ElseIf ShippingUtilities.Config.ValidateAllProperties(_BuildXMLContainer.TransactionErrorMessage) = False Then
+            _BuildXMLContainer.IsError = True
         ElseIf _DLL.IsDLLUnlocked = False Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "DLL HAS NOT BEEN UNLOCKED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "DLL HAS NOT BEEN UNLOCKED"
 
         Else
             'The transaction is valid and approved, now build the XML shipment code
-            scr = New ShipConfirmResponse
+            _ShipConfirmResponse = New ShipConfirmResponse
 
             ' Sanitizing runs only after every validator has passed, so the checks see the values
             ' as the caller entered them. The cleaned values are written back into the caller's
             ' transaction, not into a copy.
             SanitizeShippingTransaction(_ShippingTransaction)
-            BuildShipConfirmXML(_AccessRequestServiceSettings, _ShippingTransaction, ValidatedServiceCode, beb)
+            BuildShipConfirmXML(_AccessRequestServiceSettings, _ShippingTransaction, ValidatedServiceCode, _BuildXMLContainer)
 
             If _UseTestServers = True Then
-                ShippingUtilities.PostUpsRequest(beb, _ShipConfirmURLTest)
+                ShippingUtilities.PostUpsRequest(_BuildXMLContainer, _ShipConfirmURLTest)
             Else
-                ShippingUtilities.PostUpsRequest(beb, _ShipConfirmURL)
+                ShippingUtilities.PostUpsRequest(_BuildXMLContainer, _ShipConfirmURL)
             End If
 
             ' The reply is checked for a success status before BuildConfirmResponseObject reads
             ' charges and the digest.
-            GenericParseConfirmXML(beb)
-            BuildConfirmResponseObject(beb, scr)
+            GenericParseConfirmXML(_BuildXMLContainer)
+            BuildConfirmResponseObject(_BuildXMLContainer, _ShipConfirmResponse)
 
         End If
 
-        If beb.IsError = False Then
-            scr._transactionSuccessful = True
+        If _BuildXMLContainer.IsError = False Then
+            _ShipConfirmResponse._transactionSuccessful = True
         Else
             ' BuildShipConfirmErrorObject creates a new ShipConfirmResponse, which also covers the
-            ' case where validation failed and scr was never created.
-            BuildShipConfirmErrorObject(beb, scr)
+            ' case where validation failed and _ShipConfirmResponse was never created.
+            BuildShipConfirmErrorObject(_BuildXMLContainer, _ShipConfirmResponse)
         End If
 
         'Prepare the response to the application that called us
-        scr._requestXmlDoc = beb.LogBuilder.ToString
-        ' These lines run after any error object has replaced scr, so the request text, the reply
-        ' and the test-server flag are kept on failed confirms too. ProcessShipAccept reads
-        ' _confirmationFlag to refuse a confirm that was made on the test servers.
-        scr._responseXmlDoc = beb.XMLResponse.OuterXml
+        _ShipConfirmResponse._requestXmlDoc = _BuildXMLContainer.LogBuilder.ToString
+        ' These lines run after any error object has replaced _ShipConfirmResponse, so the request
+        ' text, the reply and the test-server flag are kept on failed confirms too.
+        ' ProcessShipAccept reads _confirmationFlag to refuse a confirm that was made on the test
+        ' servers.
+        _ShipConfirmResponse._responseXmlDoc = _BuildXMLContainer.XMLResponse.OuterXml
         'remember whether the test servers were used
-        scr._confirmationFlag = _UseTestServers
+        _ShipConfirmResponse._confirmationFlag = _UseTestServers
 
-        Return scr
+        Return _ShipConfirmResponse
 
     End Function
 
@@ -2020,314 +2021,314 @@ Friend Class UpsShipmentProcessor
 
     'VALIDATION
     'International forms
-    Private Function ValidateInternationalForms(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateInternationalForms(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         'CO FORM
         If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True Then
             ' CO checks: first description, no return service, then an export date and an
             ' exporting carrier taken from either the CO or the SED form.
             If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField1_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CO INTERNATIONAL FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CO INTERNATIONAL FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
             ElseIf _ShippingTransaction.InternationalForms.COForm.HasExportDateBeenEntered = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = False Then
                 ' With no SED form to fall back on, the CO form needs its own export date.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CO FORM EXPORT DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CO FORM EXPORT DATE IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.COForm.HasExportDateBeenEntered = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True AndAlso _ShippingTransaction.InternationalForms.SEDForm.HasExportDateBeenEntered = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CO FORM EXPORT DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CO FORM EXPORT DATE IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared = "" AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CO FORM EXPORTING CARRIER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CO FORM EXPORTING CARRIER IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared = "" AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True AndAlso _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CO FORM EXPORTING CARRIER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CO FORM EXPORTING CARRIER IS REQUIRED"
             End If
         End If
 
         'INVOICE FORM
-        If beb.IsError = False AndAlso _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
-            ' Every later form block starts with beb.IsError = False, so the first failing form
+        If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
+            ' Every later form block starts with _BuildXMLContainer.IsError = False, so the first failing form
             ' decides the message.
             If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INVOICE FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INVOICE FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = False AndAlso _ShippingTransaction.InternationalForms.InvoiceForm.HasInvoiceDateBeenEntered = False Then
                 ' The invoice date is required only for forward shipments; a return shipment may
                 ' leave it out.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INVOICE FORM REQUIRES INVOICE DATE FOR ALL FORWARD SHIPMENT(S)"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INVOICE FORM REQUIRES INVOICE DATE FOR ALL FORWARD SHIPMENT(S)"
             ElseIf _ShippingTransaction.InternationalForms.InvoiceForm.ReasonForExport_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INVOICE FORM REQUIRES REASON FOR EXPORT"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INVOICE FORM REQUIRES REASON FOR EXPORT"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/COMPANY NAME IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/COMPANY NAME IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/ATTENTION TO IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/ATTENTION TO IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/PHONE NUMBER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/PHONE NUMBER IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/STREET ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/STREET ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.City = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/CITY IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/CITY IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.CountryCode = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLDTO/COUNTRY CODE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLDTO/COUNTRY CODE IS REQUIRED"
             End If
         End If
 
         'NAFTA CO FORM
-        If beb.IsError = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
+        If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
             ' The message reads "INVOICE", but this branch is the NAFTA CO first-description
             ' check.
             If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INVOICE INTERNATIONAL FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INVOICE INTERNATIONAL FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
             ElseIf (_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeBeginBeenEntered = True AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeEndBeenEntered = False) OrElse (_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeBeginBeenEntered = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeEndBeenEntered = True) Then
                 ' Begin and end net cost dates must be entered together; either both or neither.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "NAFTA CO FORM  NET COST BEGIN/END DATES MUST BE PRESENT"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "NAFTA CO FORM  NET COST BEGIN/END DATES MUST BE PRESENT"
             ElseIf _ShippingTransaction.InternationalForms.NaftaCOForm.HasBlanketPeriodBeginDateBeenEntered = False OrElse _ShippingTransaction.InternationalForms.NaftaCOForm.HasBlanketPeriodEndDateBeenEntered = False Then
                 ' Both blanket period dates are required, since the builder writes them without a
                 ' test.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "NAFTA CO FORM BLANKET BEGIN/END DATES ARE REQUIRED"
-            ElseIf ValidateNaftaSoldToInformation(_ShippingTransaction, beb) = False AndAlso ValidateNaftaProducerInformation(_ShippingTransaction, beb) = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.JointProductionIndicator = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "NAFTA CO FORM PRODUCT ORIGIN COUNTRY CODE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "NAFTA CO FORM BLANKET BEGIN/END DATES ARE REQUIRED"
+            ElseIf ValidateNaftaSoldToInformation(_ShippingTransaction, _BuildXMLContainer) = False AndAlso ValidateNaftaProducerInformation(_ShippingTransaction, _BuildXMLContainer) = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.JointProductionIndicator = False AndAlso _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode = "" Then
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "NAFTA CO FORM PRODUCT ORIGIN COUNTRY CODE IS REQUIRED"
             End If
         End If
 
         'SED FORM
-        If beb.IsError = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
+        If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
             ' With a CO form, the SED export date and carrier are optional here, because the CO
             ' checks have already required one of the two forms to supply them.
             If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField1_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/DESCRIPTION FIELD1"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ONLY INVOICE INTERNATIONAL FORM CAN BE ASSOCIATED WITH A RETURN SERVICE"
             ElseIf _ShippingTransaction.InternationalForms.COForm.COFormFlag = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.HasExportDateBeenEntered = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM EXPORT DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM EXPORT DATE IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.COForm.COFormFlag = False AndAlso _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM EXPORTING CARRIER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM EXPORTING CARRIER IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBNumber_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/SCHEDULE B NUMBER"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/SCHEDULE B NUMBER"
             ElseIf _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required <> _PSEDCommodityContentContainer.ScheduleBUnitOfMeasures.X AndAlso _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBQuantity = 0 Then
                 ' Only unit X may go without a quantity; for other units a quantity of 0 is
                 ' rejected.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/SCHEDULE B QUANTITY"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM REQUIRES COMMODITY CONTENTS/SCHEDULE B QUANTITY"
             ElseIf _ShippingTransaction.InternationalForms.SEDForm.PointOfOrigin_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM REQUIRES POINT OF ORIGIN"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM REQUIRES POINT OF ORIGIN"
             ElseIf _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode = _PSEDForm.LicenseExceptionCodes.None AndAlso _ShippingTransaction.InternationalForms.SEDForm.LicenseNumber = "" Then
                 ' Without an exception code, a license number and a license date are both needed,
                 ' matching the License block the builder writes.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "LICENSE EXCEPTION CODE OR LICENSE NUMBER IS REQUIRED FOR FORM SED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "LICENSE EXCEPTION CODE OR LICENSE NUMBER IS REQUIRED FOR FORM SED"
             ElseIf _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode = _PSEDForm.LicenseExceptionCodes.None AndAlso _ShippingTransaction.InternationalForms.SEDForm.HasLicenseDateBeenEntered = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SED FORM LICENSE DATE IS REQUIRED"
-            ElseIf ValidateSEDUltimateConsignee(_ShippingTransaction, beb) Then
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SED FORM LICENSE DATE IS REQUIRED"
+            ElseIf ValidateSEDUltimateConsignee(_ShippingTransaction, _BuildXMLContainer) Then
                 'the ultimate consignee validation has set the error message
             End If
         End If
 
         ' True means an error was found, which is the reverse of ValidateString.
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'SED ultimate consignee
-    Private Function ValidateSEDUltimateConsignee(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Object
+    Private Function ValidateSEDUltimateConsignee(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Object
 
         ' Checked in the order city, street, company, country; the first missing one gives the
         ' message.
         If _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required.City_Required = "" Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE CITY IS REQUIRED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE CITY IS REQUIRED"
         ElseIf _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required.StreetAddress_Required = "" Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE STREET ADDRESS IS REQUIRED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE STREET ADDRESS IS REQUIRED"
         ElseIf _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required.CompanyOrName_Required = "" Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE COMPANY OR NAME IS REQUIRED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE COMPANY OR NAME IS REQUIRED"
         ElseIf _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required.CountryCode_Required = "" Then
-            beb.IsError = True
-            beb.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE COUNTRY CODE IS REQUIRED"
+            _BuildXMLContainer.IsError = True
+            _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/SED/ULTIMATE CONSIGNEE COUNTRY CODE IS REQUIRED"
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'NAFTA CO producer
-    Private Function ValidateNaftaProducerInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateNaftaProducerInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         ' The address is required only when no producer option is chosen, the same case in which
         ' the builder writes it.
         If _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.ProducerOption_Required = _PProducerData.ProducerOptions.NONE Then
             If _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.CompanyOrName = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/COMPANY NAME IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/COMPANY NAME IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.StreetAddress = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/STREET ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/STREET ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.City = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/CITY IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/CITY IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required.CountryCode = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/COUNTRY CODE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL FORM/NAFTA CO/PRODUCER INFORMATION/COUNTRY CODE IS REQUIRED"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'NAFTA CO sold to
-    Private Function ValidateNaftaSoldToInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateNaftaSoldToInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         ' Same required fields as for the invoice form, but only when no sold-to option is chosen.
         If _ShippingTransaction.InternationalForms.SoldToObject.SoldToOption = _PSoldToContainer.SoldToOptions.None Then
             If _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/COMPANY NAME IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/COMPANY NAME IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/ATTENTION TO IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/ATTENTION TO IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/PHONE NUMBER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/PHONE NUMBER IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/STREET ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/STREET ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.City = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/CITY IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLD TO/CITY IS REQUIRED"
             ElseIf _ShippingTransaction.InternationalForms.SoldToObject.CountryCode = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLDTO/COUNTRY CODE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "INTERNATIONAL ATTRIBUTES/SOLDTO/COUNTRY CODE IS REQUIRED"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'On call air pickup
-    Private Function ValidateOnCallAirInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateOnCallAirInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         ' The pickup date is required here, so the optional test in the builder is always met on
         ' this path.
         If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.OnCallAirFlag = True Then
             If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactName_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ON CALL AIR CONTACT NAME IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ON CALL AIR CONTACT NAME IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactPhoneNumber_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ON CALL AIR CONTACT PHONE NUMBER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ON CALL AIR CONTACT PHONE NUMBER IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.EarliestTimeReady_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ON CALL AIR EARLIEST TIME READY IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ON CALL AIR EARLIEST TIME READY IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.LatestTimeReady_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ON CALL AIR LATEST TIME READY IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ON CALL AIR LATEST TIME READY IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.HasPickUpDateBeenEntered = False Then
                 ' Checked last, after contact and ready times.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ON CALL AIR PICK UP DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ON CALL AIR PICK UP DATE IS REQUIRED"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'Credit card billing
-    Private Function ValidateCreditCardInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateCreditCardInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         ' Transportation and duties are checked separately; a card on either charge needs an
         ' expiration date and a number.
         If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.TransportationChargesPaymentOption = _TransportationPaymentContainer.TransportationPaymentOptions.Prepaid AndAlso _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillCreditCard Then
             If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.HasExpirationDateBeenEntered = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CREDIT CARD EXPIRATION DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CREDIT CARD EXPIRATION DATE IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CREDIT CARD NUMBER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CREDIT CARD NUMBER IS REQUIRED"
             End If
         End If
 
         If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.DutiesAndTaxesPaymentOption = _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.Prepaid AndAlso _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillCreditCard Then
             If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.HasExpirationDateBeenEntered = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CREDIT CARD EXPIRATION DATE IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CREDIT CARD EXPIRATION DATE IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "CREDIT CARD NUMBER IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "CREDIT CARD NUMBER IS REQUIRED"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'Return service
-    Private Function ValidateReturnServiceInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateReturnServiceInformation(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         ' A return shipment needs an alternate ship-from, exactly one package with a description,
         ' and shipper and consignee in the same country.
         If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True Then
             If _ShippingTransaction.AlternateShipFromInformation.AlternateShipFromFlag = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ALTERNATE SHIP FROM (CUSTOMER ADDRESS) IS REQUIRED WHEN USING RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ALTERNATE SHIP FROM (CUSTOMER ADDRESS) IS REQUIRED WHEN USING RETURN SERVICE"
             ElseIf _ShippingTransaction.GetTotalPackageCountInShipment > 1 Then
                 ' Zero packages never reaches this point, so more than one is the only case left
                 ' to reject.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RETURN SERVICE TRANSACTIONS CAN HAVE ONLY 1 PACKAGE IN SHIPMENT"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RETURN SERVICE TRANSACTIONS CAN HAVE ONLY 1 PACKAGE IN SHIPMENT"
             ElseIf _ShippingTransaction.GetPackageDetailFromShipment(0).Description = "" Then
                 ' Package 0 exists because the count is now exactly 1.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "PACKAGE LEVEL DESCRIPTION IS REQUIRED WHEN USING RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "PACKAGE LEVEL DESCRIPTION IS REQUIRED WHEN USING RETURN SERVICE"
             ElseIf _ShippingTransaction.ConsigneeInformation.CountryCode <> _ShippingTransaction.ShipperInformation_Required.CountryCode Then
                 ' The shipper's country is compared, not the alternate ship-from's.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SHIPPER AND CONSIGNEE COUNTRY CODE MUST MATCH"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SHIPPER AND CONSIGNEE COUNTRY CODE MUST MATCH"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'VALIDATION
     'Email notifications, also keeps only the valid email addresses
-    Private Function ValidateEmailNotifications(ByVal _ShippingTransaction As ShippingTransaction, ByVal beb As ResponseBase) As Boolean
+    Private Function ValidateEmailNotifications(ByVal _ShippingTransaction As ShippingTransaction, ByVal _BuildXMLContainer As ResponseBase) As Boolean
 
         Dim _MaxEmailAddresses As Integer
         Dim _EmailAddressesArray() As String
@@ -2364,29 +2365,29 @@ Friend Class UpsShipmentProcessor
             ' An error is reported only when no valid address is left after filtering, not when
             ' some addresses were dropped.
             If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailAddresses_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "QV EMAIL ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "QV EMAIL ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode = _PQVEmailNotificationContainer.QVNotificationCodes.ReturnNotification Then
                 ' A return notification needs a from address and an RS1 or RS3 return service.
                 ' Every other QV code may not be combined with any return service.
                 If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress = "" Then
-                    beb.IsError = True
-                    beb.TransactionErrorMessage = "QV FROM EMAIL ADDRESS IS REQUIRED WHEN USING RETURN NOTIFICATION"
+                    _BuildXMLContainer.IsError = True
+                    _BuildXMLContainer.TransactionErrorMessage = "QV FROM EMAIL ADDRESS IS REQUIRED WHEN USING RETURN NOTIFICATION"
                 ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = False Then
-                    beb.IsError = True
-                    beb.TransactionErrorMessage = "QV RETURN NOTIFICATION MUST BE COMBINED WITH RS1 OR RS3 RETURN SERVICE"
+                    _BuildXMLContainer.IsError = True
+                    _BuildXMLContainer.TransactionErrorMessage = "QV RETURN NOTIFICATION MUST BE COMBINED WITH RS1 OR RS3 RETURN SERVICE"
                 ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode <> _PReturnServiceContainer.ReturnServiceCodes.ReturnService1 AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode <> _PReturnServiceContainer.ReturnServiceCodes.ReturnService3 Then
-                    beb.IsError = True
-                    beb.TransactionErrorMessage = "QV RETURN NOTIFICATION MUST BE COMBINED WITH RS1 OR RS3 RETURN SERVICE"
+                    _BuildXMLContainer.IsError = True
+                    _BuildXMLContainer.TransactionErrorMessage = "QV RETURN NOTIFICATION MUST BE COMBINED WITH RS1 OR RS3 RETURN SERVICE"
                 End If
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True Then
                 ' Only return notification may be combined with a return service.
-                beb.IsError = True
-                beb.TransactionErrorMessage = "SELECTED QV SERVICE CANNOT BE COMBINED WITH RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "SELECTED QV SERVICE CANNOT BE COMBINED WITH RETURN SERVICE"
             End If
 
             'subject and from address are only sent with a return notification
-            If beb.IsError = False AndAlso _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode <> _PQVEmailNotificationContainer.QVNotificationCodes.ReturnNotification Then
+            If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode <> _PQVEmailNotificationContainer.QVNotificationCodes.ReturnNotification Then
                 ' Subject and from address are cleared on the caller's object for every code
                 ' except return notification. This is why the optional Subject and
                 ' FromEMailAddress tags in the QV Notification block only appear for a return
@@ -2397,7 +2398,7 @@ Friend Class UpsShipmentProcessor
         End If
 
         'RECEIVER RETURN NOTIFICATION
-        If beb.IsError = False AndAlso _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.ReceiverReturnNotificationFlag = True Then
+        If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.ReceiverReturnNotificationFlag = True Then
             ' Same filtering as for QV: the list is rebuilt from valid addresses only, with a
             ' fixed cap of 2 entries inspected.
             _ReceiverEmailAddressesArray = _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailAddresses_Required.Split(";"c)
@@ -2418,64 +2419,64 @@ Friend Class UpsShipmentProcessor
             ' A missing return service is reported before an empty address list, even when both
             ' apply.
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = False Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION MUST BE COMBINED WITH RETURN SERVICE"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION MUST BE COMBINED WITH RETURN SERVICE"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailAddresses_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION EMAIL ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION EMAIL ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromAddress_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION EMAIL FROM ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RECEIVER RETURN NOTIFICATION EMAIL FROM ADDRESS IS REQUIRED"
             End If
         End If
 
         'ELECTRONIC RETURN LABEL
-        If beb.IsError = False AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode = _PReturnServiceContainer.ReturnServiceCodes.ElectronicReturnLabel Then
+        If _BuildXMLContainer.IsError = False AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode = _PReturnServiceContainer.ReturnServiceCodes.ElectronicReturnLabel Then
             ' ERL recipient and from address are required. The optional fields are written only
             ' when filled in.
             If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailAddress_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ELECTRONIC RETURN LABEL EMAIL ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ELECTRONIC RETURN LABEL EMAIL ADDRESS IS REQUIRED"
             ElseIf _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromAddress_Required = "" Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "ELECTRONIC RETURN LABEL EMAIL FROM ADDRESS IS REQUIRED"
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "ELECTRONIC RETURN LABEL EMAIL FROM ADDRESS IS REQUIRED"
             End If
         End If
 
-        Return beb.IsError
+        Return _BuildXMLContainer.IsError
 
     End Function
 
     'SHIP CONFIRM
-    Private Sub GenericParseConfirmXML(ByVal beb As ResponseBase)
+    Private Sub GenericParseConfirmXML(ByVal _BuildXMLContainer As ResponseBase)
 
         'Check to see if UPS approved the shipment (success) or if there are any errors
-        If beb.IsError = False Then
+        If _BuildXMLContainer.IsError = False Then
             ' A reply without a status description is treated as a failure, with no carrier
             ' message or code.
-            If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/ResponseStatusDescription").Count = 0 Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RESPONSE STATUS DESCRIPTION NOT FOUND"
+            If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/ResponseStatusDescription").Count = 0 Then
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RESPONSE STATUS DESCRIPTION NOT FOUND"
                 Exit Sub
             End If
 
-            Dim xml_node As XmlNode = beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/ResponseStatusDescription")
+            Dim xml_node As XmlNode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/ResponseStatusDescription")
             ' Success is matched without regard to case. Any other text is an error, with the
             ' carrier's description and code copied when present.
             If xml_node.InnerText.ToUpper <> "SUCCESS" Then
-                beb.IsError = True
+                _BuildXMLContainer.IsError = True
 
                 ' If the reply carries no description, the message keeps whatever ResponseBase
                 ' already held.
-                If (beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/Error/ErrorDescription").Count <> 0) Then
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/Error/ErrorDescription").Count <> 0) Then
 
-                    beb.TransactionErrorMessage = beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/Error/ErrorDescription").InnerText
+                    _BuildXMLContainer.TransactionErrorMessage = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/Error/ErrorDescription").InnerText
 
                 End If
 
-                If (beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/Error/ErrorCode").Count <> 0) Then
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/Response/Error/ErrorCode").Count <> 0) Then
 
-                    beb.TransactionErrorCode = beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/Error/ErrorCode").InnerText
+                    _BuildXMLContainer.TransactionErrorCode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/Response/Error/ErrorCode").InnerText
 
                 End If
 
@@ -2486,30 +2487,30 @@ Friend Class UpsShipmentProcessor
 
     'SHIP ACCEPT
     'Checks for success and also error messages returned
-    Private Sub GenericParseAcceptXML(ByVal beb As ResponseBase)
+    Private Sub GenericParseAcceptXML(ByVal _BuildXMLContainer As ResponseBase)
 
         'Check to see if UPS approved the shipment (success) or if there are any errors
-        If beb.IsError = False Then
+        If _BuildXMLContainer.IsError = False Then
 
-            If beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/ResponseStatusDescription").Count = 0 Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RESPONSE STATUS DESCRIPTION NOT FOUND"
+            If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/ResponseStatusDescription").Count = 0 Then
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RESPONSE STATUS DESCRIPTION NOT FOUND"
                 Exit Sub
             End If
 
-            Dim xml_node As XmlNode = beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/ResponseStatusDescription")
+            Dim xml_node As XmlNode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/ResponseStatusDescription")
             If xml_node.InnerText.ToUpper <> "SUCCESS" Then
-                beb.IsError = True
+                _BuildXMLContainer.IsError = True
 
-                If (beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/Error/ErrorDescription").Count <> 0) Then
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/Error/ErrorDescription").Count <> 0) Then
 
-                    beb.TransactionErrorMessage = beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/Error/ErrorDescription").InnerText
+                    _BuildXMLContainer.TransactionErrorMessage = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/Error/ErrorDescription").InnerText
 
                 End If
 
-                If (beb.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/Error/ErrorCode").Count <> 0) Then
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentAcceptResponse/Response/Error/ErrorCode").Count <> 0) Then
 
-                    beb.TransactionErrorCode = beb.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/Error/ErrorCode").InnerText
+                    _BuildXMLContainer.TransactionErrorCode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentAcceptResponse/Response/Error/ErrorCode").InnerText
 
                 End If
             End If
@@ -2519,31 +2520,31 @@ Friend Class UpsShipmentProcessor
 
     'VOID
     'Checks for success and also error messages returned
-    Private Sub GenericParseVoidXML(ByVal beb As ResponseBase)
+    Private Sub GenericParseVoidXML(ByVal _BuildXMLContainer As ResponseBase)
 
         'Check to see if UPS approved the void (success) or if there are any errors
-        If beb.IsError = False Then
-            If beb.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/ResponseStatusCode").Count = 0 Then
-                beb.IsError = True
-                beb.TransactionErrorMessage = "RESPONSE STATUS CODE NOT FOUND"
+        If _BuildXMLContainer.IsError = False Then
+            If _BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/ResponseStatusCode").Count = 0 Then
+                _BuildXMLContainer.IsError = True
+                _BuildXMLContainer.TransactionErrorMessage = "RESPONSE STATUS CODE NOT FOUND"
                 Exit Sub
             End If
 
-            Dim xml_node As XmlNode = beb.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/ResponseStatusCode")
+            Dim xml_node As XmlNode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/ResponseStatusCode")
 
             ' The void reply is judged by its status code, trimmed, which must be exactly "1", not
             ' by a description text as in confirm and accept.
             If xml_node.InnerText.Trim.ToUpper <> "1" Then
-                beb.IsError = True
-                If (beb.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/Error/ErrorDescription").Count <> 0) Then
+                _BuildXMLContainer.IsError = True
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/Error/ErrorDescription").Count <> 0) Then
 
-                    beb.TransactionErrorMessage = beb.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/Error/ErrorDescription").InnerText
+                    _BuildXMLContainer.TransactionErrorMessage = _BuildXMLContainer.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/Error/ErrorDescription").InnerText
 
                 End If
 
-                If (beb.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/Error/ErrorCode").Count <> 0) Then
+                If (_BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/Response/Error/ErrorCode").Count <> 0) Then
 
-                    beb.TransactionErrorCode = beb.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/Error/ErrorCode").InnerText
+                    _BuildXMLContainer.TransactionErrorCode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Response/Error/ErrorCode").InnerText
 
                 End If
             End If
@@ -2553,22 +2554,22 @@ Friend Class UpsShipmentProcessor
 
     'VOID
     'Builds the response object
-    Private Sub BuildVoidResponseObject(ByVal beb As ResponseBase, ByVal _VoidResponse As VoidResponse)
+    Private Sub BuildVoidResponseObject(ByVal _BuildXMLContainer As ResponseBase, ByVal _VoidResponse As VoidResponse)
         'Only build if we have no errors to date
-        If beb.IsError = True Then
+        If _BuildXMLContainer.IsError = True Then
             Exit Sub
         End If
         ' Shipment-level status and package-level results are both optional; missing nodes leave
         ' the fields as they were.
-        If beb.XMLResponse.SelectNodes("//VoidShipmentResponse/Status/StatusCode/Code").Count <> 0 Then
-            _VoidResponse._StatusCode = CType(beb.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Status/StatusCode/Code").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/Status/StatusCode/Code").Count <> 0 Then
+            _VoidResponse._StatusCode = _BuildXMLContainer.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Status/StatusCode/Code").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//VoidShipmentResponse/Status/StatusCode/Description").Count <> 0 Then
-            _VoidResponse._StatusDescription = CType(beb.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Status/StatusCode/Description").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/Status/StatusCode/Description").Count <> 0 Then
+            _VoidResponse._StatusDescription = _BuildXMLContainer.XMLResponse.SelectSingleNode("//VoidShipmentResponse/Status/StatusCode/Description").InnerText
         End If
 
         'PACKAGE RESULTS
-        Dim _PackageVoidTagResults As XmlNodeList = beb.XMLResponse.SelectNodes("//VoidShipmentResponse/PackageLevelResults")
+        Dim _PackageVoidTagResults As XmlNodeList = _BuildXMLContainer.XMLResponse.SelectNodes("//VoidShipmentResponse/PackageLevelResults")
         If _PackageVoidTagResults.Count <> 0 Then
             ' Sized only when results exist; a void reply without package results leaves the array
             ' as it was.
@@ -2584,13 +2585,13 @@ Friend Class UpsShipmentProcessor
             _VoidPackageLevel = _PackageVoidTagResults.Item(i)
 
             If _VoidPackageLevel.SelectNodes("./TrackingNumber").Count <> 0 Then
-                _VoidResponse._VoidPackageResult(i)._TrackingNumber = CType(_VoidPackageLevel.SelectSingleNode("./TrackingNumber").InnerText, String)
+                _VoidResponse._VoidPackageResult(i)._TrackingNumber = _VoidPackageLevel.SelectSingleNode("./TrackingNumber").InnerText
             End If
             If _VoidPackageLevel.SelectNodes("./StatusCode/Code").Count <> 0 Then
-                _VoidResponse._VoidPackageResult(i)._StatusCode = CType(_VoidPackageLevel.SelectSingleNode("./StatusCode/Code").InnerText, String)
+                _VoidResponse._VoidPackageResult(i)._StatusCode = _VoidPackageLevel.SelectSingleNode("./StatusCode/Code").InnerText
             End If
             If _VoidPackageLevel.SelectNodes("./StatusCode/Description").Count <> 0 Then
-                _VoidResponse._VoidPackageResult(i)._StatusDescription = CType(_VoidPackageLevel.SelectSingleNode("./StatusCode/Description").InnerText, String)
+                _VoidResponse._VoidPackageResult(i)._StatusDescription = _VoidPackageLevel.SelectSingleNode("./StatusCode/Description").InnerText
             End If
 
         Next
@@ -2599,58 +2600,58 @@ Friend Class UpsShipmentProcessor
 
     'SHIP CONFIRM
     'Builds the response object
-    Private Sub BuildConfirmResponseObject(ByVal beb As ResponseBase, ByVal scr As ShipConfirmResponse)
+    Private Sub BuildConfirmResponseObject(ByVal _BuildXMLContainer As ResponseBase, ByVal _ShipConfirmResponse As ShipConfirmResponse)
         'Only build if we have no errors to date
-        If beb.IsError = True Then
+        If _BuildXMLContainer.IsError = True Then
             Exit Sub
         End If
 
         'MONETARY - PRICING CONTAINER
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/MonetaryValue").Count <> 0 Then
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/MonetaryValue").Count <> 0 Then
             ' Same optional-node pattern as the accept reply. The paths have no ShipmentResults
             ' level because the confirm reply holds the charges directly.
-            scr._transportationCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/MonetaryValue").InnerText, Decimal)
+            _ShipConfirmResponse._transportationCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/CurrencyCode").Count <> 0 Then
-            scr._transportationChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/CurrencyCode").Count <> 0 Then
+            _ShipConfirmResponse._transportationChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TransportationCharges/CurrencyCode").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
-            scr._serviceOptionCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").Count <> 0 Then
+            _ShipConfirmResponse._serviceOptionCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
-            scr._serviceOptionChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").Count <> 0 Then
+            _ShipConfirmResponse._serviceOptionChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/ServiceOptionsCharges/CurrencyCode").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/MonetaryValue").Count <> 0 Then
-            scr._totalShipmentCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/MonetaryValue").Count <> 0 Then
+            _ShipConfirmResponse._totalShipmentCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/CurrencyCode").Count <> 0 Then
-            scr._totalShipmentChargeCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/CurrencyCode").Count <> 0 Then
+            _ShipConfirmResponse._totalShipmentChargeCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentCharges/TotalCharges/CurrencyCode").InnerText
         End If
         'NEGOTIATED RATES RESULTS
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").Count <> 0 Then
-            scr._negotiatedRatesCharge = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").Count <> 0 Then
+            _ShipConfirmResponse._negotiatedRatesCharge = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/MonetaryValue").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").Count <> 0 Then
-            scr._negotiatedRatesCurrency = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").Count <> 0 Then
+            _ShipConfirmResponse._negotiatedRatesCurrency = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/NegotiatedRates/NetSummaryCharges/GrandTotal/CurrencyCode").InnerText
         End If
 
 
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/BillingWeight/Weight").Count <> 0 Then
-            scr._billingWeight = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/BillingWeight/Weight").InnerText, Decimal)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/BillingWeight/Weight").Count <> 0 Then
+            _ShipConfirmResponse._billingWeight = CType(_BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/BillingWeight/Weight").InnerText, Decimal)
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/BillingWeight/UnitOfMeasurement/Code").Count <> 0 Then
-            scr._billingWeightUnit = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/BillingWeight/UnitOfMeasurement/Code").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/BillingWeight/UnitOfMeasurement/Code").Count <> 0 Then
+            _ShipConfirmResponse._billingWeightUnit = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/BillingWeight/UnitOfMeasurement/Code").InnerText
         End If
 
         'TRACKING INFORMATION
         'Shipment ID
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentIdentificationNumber").Count <> 0 Then
-            scr._shipmentIdentificationNumber = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentIdentificationNumber").InnerText, String)
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentIdentificationNumber").Count <> 0 Then
+            _ShipConfirmResponse._shipmentIdentificationNumber = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentIdentificationNumber").InnerText
         End If
-        If beb.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentDigest").Count <> 0 Then
+        If _BuildXMLContainer.XMLResponse.SelectNodes("//ShipmentConfirmResponse/ShipmentDigest").Count <> 0 Then
             ' The digest is stored in _responseNotes, which
             ' BuildAccessRequestServiceXMLForShipment sends back as ShipmentDigest.
-            scr._responseNotes = CType(beb.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentDigest").InnerText, String)
+            _ShipConfirmResponse._responseNotes = _BuildXMLContainer.XMLResponse.SelectSingleNode("//ShipmentConfirmResponse/ShipmentDigest").InnerText
         End If
 
 

@@ -90,12 +90,10 @@ Friend Class LabelPrinter
     ''' </summary>
     Private Function PrintString(ByVal s As String) As Boolean
         If IsNothing(s) OrElse s = "" Then Return False
-        Dim iLength As Integer
-        iLength = s.Length
         Dim nSize As Integer
         ' The byte count is the character count, which matches the ANSI buffer when each character
         ' takes one byte, e.g. "ABC" gives 3 bytes.
-        nSize = iLength
+        nSize = s.Length
         Dim ptrString As IntPtr
         ptrString = Marshal.StringToCoTaskMemAnsi(s)
         Dim bSuccess As Boolean
@@ -232,7 +230,7 @@ Friend Class LabelPrinter
 
                     ' The report prints twice. The first failed copy stops the loop, so a failure
                     ' on the second copy leaves one copy printed.
-                    For i = 1 To 2
+                    For i = 1 To HighValueReportCopies
                         If PrintString(ShipmentResponse.HighValueReportData) = False Then
                             rstrError = "ERROR IN PRINT REQUEST"
                             Exit For
@@ -275,7 +273,7 @@ Friend Class LabelPrinter
                 If ShipmentResponse.HighValueReportData <> "" Then
                     Dim i As Integer
 
-                    For i = 1 To 2
+                    For i = 1 To HighValueReportCopies
                         If PrintString(ShipmentResponse.HighValueReportData) = False Then
                             rstrError = "ERROR IN PRINT REQUEST"
                             Exit For

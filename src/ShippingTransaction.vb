@@ -112,22 +112,21 @@ Public Class ShippingTransaction
         Return ShippingUtilities.IsValidEmail(TargetEmailAddress)
     End Function
 
-    Private _rsc As New _PReturnServiceContainer
+    Private _ReturnServiceInformation As New _PReturnServiceContainer
     Public ReadOnly Property ReturnServiceInformation() As _PReturnServiceContainer
         Get
-            Return _rsc
+            Return _ReturnServiceInformation
         End Get
     End Property
 
-    Private _ssoc As New _PShipmentServiceOptionsContainer
+    Private _ShipmentServiceOptions As New _PShipmentServiceOptionsContainer
     Public ReadOnly Property ShipmentServiceOptions() As _PShipmentServiceOptionsContainer
         Get
-            Return _ssoc
+            Return _ShipmentServiceOptions
         End Get
     End Property
     ''' <summary>
-    ''' The add method checks the literal 200 rather than this constant, so a change to the limit
-    ''' must be made in both places.
+    ''' AddPackageToShipment refuses a package once the shipment holds this many.
     ''' </summary>
     Private Const _MaxPackageCountPerShipment As Integer = 200
     ''' <summary>
@@ -241,8 +240,8 @@ Public Class ShippingTransaction
     End Sub
     Public Overloads Function AddPackageToShipment(ByVal PackageToAdd As Package) As Boolean
         If IsNothing(PackageToAdd) Then Return False
-        ' At 200 packages further adds return False and leave the list unchanged.
-        If _packages.Count >= 200 Then Return False
+        ' At the limit further adds return False and leave the list unchanged.
+        If _packages.Count >= _MaxPackageCountPerShipment Then Return False
 
         _packages.Add(PackageToAdd._GetPackageData)
         Return True

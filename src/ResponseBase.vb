@@ -3,12 +3,12 @@ Option Explicit On
 Imports System.Xml
 Imports System.Text
 ''' <summary>
-''' Carries one response document with its error state and a log buffer. The error code and message
-''' start as "" rather than Nothing.
+''' Carries one response document with its error state and the request text. The error code and
+''' message start as "" rather than Nothing.
 ''' </summary>
 Friend Class ResponseBase
 
-    Private _SB As New StringBuilder
+    Private _RequestBuilder As New StringBuilder
 
     Private _IsError As Boolean = False
 
@@ -65,14 +65,14 @@ Friend Class ResponseBase
         End Set
     End Property
 
-    Public Property LogBuilder() As StringBuilder
+    Public Property RequestBuilder() As StringBuilder
         Get
-            Return _SB
+            Return _RequestBuilder
         End Get
         Set(ByVal Value As StringBuilder)
-            ' Unlike the other setters this one has no Nothing check, so LogBuilder can be set to
-            ' Nothing.
-            _SB = Value
+            ' Unlike the other setters this one has no Nothing check, so RequestBuilder can be set
+            ' to Nothing.
+            _RequestBuilder = Value
         End Set
     End Property
 End Class

@@ -154,15 +154,15 @@ Module ShippingUtilities
 #Region "Networking Functions"
 
     ''' <summary>
-    ''' Sends a GET whose full URL is the LogBuilder text. It is skipped when the transaction has
-    ''' already failed, so a chain of calls stops at the first error.
+    ''' Sends a GET whose full URL is the RequestBuilder text. It is skipped when the transaction
+    ''' has already failed, so a chain of calls stops at the first error.
     ''' </summary>
     Friend Sub SendUspsRequest(ByVal transaction As ResponseBase)
 
         If transaction.IsError Then Exit Sub
 
         Try
-            Dim request As WebRequest = WebRequest.Create(transaction.LogBuilder.ToString)
+            Dim request As WebRequest = WebRequest.Create(transaction.RequestBuilder.ToString)
             request.Timeout = TimeoutMilliseconds
 
             If Config.ProxyEnabled Then
@@ -210,7 +210,7 @@ Module ShippingUtilities
             request.Method = "POST"
             ' ContentLength is the UTF-8 byte count, which matches StreamWriter's default UTF-8
             ' encoding. Writing with another encoding would make the length wrong.
-            request.ContentLength = System.Text.Encoding.UTF8.GetByteCount(transaction.LogBuilder.ToString)
+            request.ContentLength = System.Text.Encoding.UTF8.GetByteCount(transaction.RequestBuilder.ToString)
             request.ContentType = "application/x-www-form-urlencoded"
 
             If Config.ProxyEnabled Then
@@ -235,7 +235,7 @@ Module ShippingUtilities
             ' GetResponse so the body is complete.
             Dim writer As New StreamWriter(request.GetRequestStream())
 
-            writer.Write(transaction.LogBuilder.ToString)
+            writer.Write(transaction.RequestBuilder.ToString)
             writer.Close()
 
             Dim reader As StreamReader = New StreamReader(request.GetResponse.GetResponseStream())
@@ -264,7 +264,7 @@ Module ShippingUtilities
             Dim request As WebRequest = WebRequest.Create(url)
             request.Timeout = TimeoutMilliseconds
             request.Method = "POST"
-            request.ContentLength = System.Text.Encoding.UTF8.GetByteCount(transaction.LogBuilder.ToString)
+            request.ContentLength = System.Text.Encoding.UTF8.GetByteCount(transaction.RequestBuilder.ToString)
             request.ContentType = "application/x-www-form-urlencoded"
 
             If Config.ProxyEnabled Then
@@ -287,7 +287,7 @@ Module ShippingUtilities
 
             Dim writer As New StreamWriter(request.GetRequestStream())
 
-            writer.Write(transaction.LogBuilder.ToString)
+            writer.Write(transaction.RequestBuilder.ToString)
             writer.Close()
 
             Dim reader As StreamReader = New StreamReader(request.GetResponse.GetResponseStream())

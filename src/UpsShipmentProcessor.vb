@@ -3,9 +3,9 @@ Imports System.Xml
 ''' <summary>
 ''' Builds the carrier XML requests for confirm, accept and void, posts them through
 ''' ShippingUtilities.PostUpsRequest and maps the replies onto response objects. Each public call
-''' carries its state in one ResponseBase: the request text goes into LogBuilder, the reply comes
-''' back in XMLResponse, and IsError with TransactionErrorMessage and TransactionErrorCode stops the
-''' later steps once set.
+''' carries its state in one ResponseBase: the request text goes into RequestBuilder, the reply
+''' comes back in XMLResponse, and IsError with TransactionErrorMessage and TransactionErrorCode
+''' stops the later steps once set.
 ''' </summary>
 Friend Class UpsShipmentProcessor
 
@@ -34,67 +34,67 @@ Friend Class UpsShipmentProcessor
     Private Sub BuildAccessRequestServiceXMLForShipment(_AccessRequestServiceSettings As UPSLicenseCredentials, _BuildXMLContainer As ResponseBase, _ShipConfirmResponse As ShipConfirmResponse)
         ' The accept request reuses the same two-document layout as the confirm request. Only the
         ' digest from the confirm reply identifies the shipment.
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.RequestBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.RequestBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.RequestBuilder.Append("</AccessRequest>")
 
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<ShipmentAcceptRequest>")
-        _BuildXMLContainer.LogBuilder.Append("<Request>")
-        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<RequestAction>ShipAccept</RequestAction>")
-        _BuildXMLContainer.LogBuilder.Append("<RequestOption>01</RequestOption>")
-        _BuildXMLContainer.LogBuilder.Append("</Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<ShipmentAcceptRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("<Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.RequestBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<RequestAction>ShipAccept</RequestAction>")
+        _BuildXMLContainer.RequestBuilder.Append("<RequestOption>01</RequestOption>")
+        _BuildXMLContainer.RequestBuilder.Append("</Request>")
         ' _responseNotes is filled from ShipmentDigest by BuildConfirmResponseObject. A
         ' ShipConfirmResponse built any other way carries no digest.
-        _BuildXMLContainer.LogBuilder.Append("<ShipmentDigest>" & _ShipConfirmResponse._responseNotes & "</ShipmentDigest>")
-        _BuildXMLContainer.LogBuilder.Append("</ShipmentAcceptRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("<ShipmentDigest>" & _ShipConfirmResponse._responseNotes & "</ShipmentDigest>")
+        _BuildXMLContainer.RequestBuilder.Append("</ShipmentAcceptRequest>")
 
     End Sub
 
     Private Sub BuildAccessRequestServiceXMLForVoid(_AccessRequestServiceSettings As UPSLicenseCredentials, _VoidShipmentIdentificationNumber As String, _BuildXMLContainer As ResponseBase, _VirtualLadingTrackingNumbers As String())
 
         ' Same credential block as the other requests, followed by the void document.
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.RequestBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.RequestBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.RequestBuilder.Append("</AccessRequest>")
 
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<VoidShipmentRequest>")
-        _BuildXMLContainer.LogBuilder.Append("<Request>")
-        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<RequestAction>1</RequestAction>")
-        _BuildXMLContainer.LogBuilder.Append("<RequestOption></RequestOption>")
-        _BuildXMLContainer.LogBuilder.Append("</Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<VoidShipmentRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("<Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.RequestBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<RequestAction>1</RequestAction>")
+        _BuildXMLContainer.RequestBuilder.Append("<RequestOption></RequestOption>")
+        _BuildXMLContainer.RequestBuilder.Append("</Request>")
 
-        _BuildXMLContainer.LogBuilder.Append("<ExpandedVoidShipment>")
+        _BuildXMLContainer.RequestBuilder.Append("<ExpandedVoidShipment>")
 
         ' The identification number was cleaned by ValidateString in ProcessVoid: upper-cased,
         ' spaces removed, escaped.
-        _BuildXMLContainer.LogBuilder.Append("<ShipmentIdentificationNumber>" & _VoidShipmentIdentificationNumber & "</ShipmentIdentificationNumber>")
+        _BuildXMLContainer.RequestBuilder.Append("<ShipmentIdentificationNumber>" & _VoidShipmentIdentificationNumber & "</ShipmentIdentificationNumber>")
 
         ' ProcessVoid has already turned a Nothing array into an empty one, so Length is safe
         ' here. An empty array sends only the shipment number.
         If _VirtualLadingTrackingNumbers.Length <> 0 Then
             For i As Integer = 0 To _VirtualLadingTrackingNumbers.Length - 1
-                _BuildXMLContainer.LogBuilder.Append("<TrackingNumber>" & _VirtualLadingTrackingNumbers(i) & "</TrackingNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<TrackingNumber>" & _VirtualLadingTrackingNumbers(i) & "</TrackingNumber>")
             Next
 
         End If
 
-        _BuildXMLContainer.LogBuilder.Append("</ExpandedVoidShipment>")
+        _BuildXMLContainer.RequestBuilder.Append("</ExpandedVoidShipment>")
 
-        _BuildXMLContainer.LogBuilder.Append("</VoidShipmentRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("</VoidShipmentRequest>")
 
 
     End Sub
@@ -105,29 +105,29 @@ Friend Class UpsShipmentProcessor
         ' The outer condition matches the four flags tested inside, so InternationalForms is never
         ' written empty.
         If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True OrElse _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True OrElse _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True OrElse _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
-            _BuildXMLContainer.LogBuilder.Append("<InternationalForms>")
+            _BuildXMLContainer.RequestBuilder.Append("<InternationalForms>")
 
 
             ' The FormType codes are written in the order CO, invoice, NAFTA CO, SED, while the
             ' Product blocks below come in the order invoice, NAFTA CO, CO, SED. Each Product
             ' block repeats its own code, so a change to a code has to be made in both places.
             If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<FormType>03</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>03</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<FormType>01</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>01</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<FormType>04</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>04</FormType>")
             End If
 
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<FormType>02</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>02</FormType>")
 
                 'optional sed filing options code
-                _BuildXMLContainer.LogBuilder.Append("<SEDFilingOption>" & _ShippingTransaction.InternationalForms.SEDForm.GetFilingOptionCode() & "</SEDFilingOption>")
+                _BuildXMLContainer.RequestBuilder.Append("<SEDFilingOption>" & _ShippingTransaction.InternationalForms.SEDForm.GetFilingOptionCode() & "</SEDFilingOption>")
 
             End If
             'contacts required if sed form is chosen ,optional if nafta co is chosen else not required
@@ -135,7 +135,7 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True OrElse _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
                 ' Contacts is opened and closed under the same condition, SED or NAFTA CO. Every
                 ' child written inside must sit under one of those two flags.
-                _BuildXMLContainer.LogBuilder.Append("<Contacts>")
+                _BuildXMLContainer.RequestBuilder.Append("<Contacts>")
                 If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
 
 
@@ -145,89 +145,89 @@ Friend Class UpsShipmentProcessor
                     If _ShippingTransaction.InternationalForms.SEDForm.ForwardingAgentInformation.ForwardingAgentFlag = True Then
                         With _ShippingTransaction.InternationalForms.SEDForm.ForwardingAgentInformation
                             'FORWARDING AGENT
-                            _BuildXMLContainer.LogBuilder.Append("<ForwardAgent>")
-                            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                            _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIdentificationNumber_Required & "</TaxIdentificationNumber>")
-                            _BuildXMLContainer.LogBuilder.Append("<Address>")
-                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                            _BuildXMLContainer.LogBuilder.Append("</Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("<ForwardAgent>")
+                            _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                            _BuildXMLContainer.RequestBuilder.Append("<TaxIdentificationNumber>" & .TaxIdentificationNumber_Required & "</TaxIdentificationNumber>")
+                            _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                            If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                            _BuildXMLContainer.RequestBuilder.Append("<City>" & .City_Required & "</City>")
+                            If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                            If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("</Address>")
                             'LOOP IN VALIDATOR FOR SEL NUMBER AND CAPTURE SEL NUMBER
                             'NOT SENT TO UPS YET THERE IS NO XML TAG.
-                            _BuildXMLContainer.LogBuilder.Append("</ForwardAgent>")
+                            _BuildXMLContainer.RequestBuilder.Append("</ForwardAgent>")
                         End With
                     End If
                     ' Written for every SED form. Company, street, city and country were checked
                     ' to be non-empty before the request was built.
                     With _ShippingTransaction.InternationalForms.SEDForm.UltimateConsigneeInformation_Required
                         'ULTIMATE CONSIGNEE
-                        _BuildXMLContainer.LogBuilder.Append("<UltimateConsignee>")
-                        _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                        _BuildXMLContainer.LogBuilder.Append("<Address>")
-                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                        If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                        If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                        _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                        If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                        If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                        _BuildXMLContainer.LogBuilder.Append("</Address>")
-                        _BuildXMLContainer.LogBuilder.Append("</UltimateConsignee>")
+                        _BuildXMLContainer.RequestBuilder.Append("<UltimateConsignee>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                        If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                        If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                        _BuildXMLContainer.RequestBuilder.Append("<City>" & .City_Required & "</City>")
+                        If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                        If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("</UltimateConsignee>")
                     End With
 
                     If _ShippingTransaction.InternationalForms.SEDForm.IntermediateConsigneeInformation.IntermediateConsigneeFlag = True Then
 
                         With _ShippingTransaction.InternationalForms.SEDForm.IntermediateConsigneeInformation
                             'INTERMEDIATE UOG-EE-5LL5Z
-                            _BuildXMLContainer.LogBuilder.Append("<IntermediateConsignee>")
-                            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-                            _BuildXMLContainer.LogBuilder.Append("<Address>")
-                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-                            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
-                            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
-                            _BuildXMLContainer.LogBuilder.Append("</Address>")
-                            _BuildXMLContainer.LogBuilder.Append("</IntermediateConsignee>")
+                            _BuildXMLContainer.RequestBuilder.Append("<IntermediateConsignee>")
+                            _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+                            _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+                            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                            If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                            _BuildXMLContainer.RequestBuilder.Append("<City>" & .City_Required & "</City>")
+                            If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                            If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode_Required & "</CountryCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("</IntermediateConsignee>")
                         End With
                     End If
                 End If
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                     'PRODUCER UNW-IP-6756C
-                    _BuildXMLContainer.LogBuilder.Append("<Producer>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Producer>")
 
                     Dim _PData As _PProducerData = _ShippingTransaction.InternationalForms.NaftaCOForm.ProducerInformation_Required
                     'OPTIONAL
                     If _PData.ProducerOption_Required <> _PProducerData.ProducerOptions.NONE Then
-                        _BuildXMLContainer.LogBuilder.Append("<Option>" & _PData.TranslateProducerOption & "</Option>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Option>" & _PData.TranslateProducerOption & "</Option>")
                     End If
                     If _PData.ProducerOption_Required = _PProducerData.ProducerOptions.NONE Then
-                        _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & _PData.CompanyOrName & "</CompanyName>")
-                        _BuildXMLContainer.LogBuilder.Append("<Address>")
-                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _PData.StreetAddress & "</AddressLine1>")
-                        If _PData.RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _PData.RoomFloorOrSuite & "</AddressLine2>")
-                        If _PData.Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _PData.Department & "</AddressLine3>")
-                        _BuildXMLContainer.LogBuilder.Append("<City>" & _PData.City & "</City>")
-                        If _PData.StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _PData.StateProvinceCode & "</StateProvinceCode>")
-                        If _PData.PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _PData.PostalCode & "</PostalCode>")
-                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _PData.CountryCode & "</CountryCode>")
-                        _BuildXMLContainer.LogBuilder.Append("</Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & _PData.CompanyOrName & "</CompanyName>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & _PData.StreetAddress & "</AddressLine1>")
+                        If _PData.RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & _PData.RoomFloorOrSuite & "</AddressLine2>")
+                        If _PData.Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & _PData.Department & "</AddressLine3>")
+                        _BuildXMLContainer.RequestBuilder.Append("<City>" & _PData.City & "</City>")
+                        If _PData.StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & _PData.StateProvinceCode & "</StateProvinceCode>")
+                        If _PData.PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _PData.PostalCode & "</PostalCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _PData.CountryCode & "</CountryCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("</Address>")
 
-                        If _PData.TaxIdentificationNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & _PData.TaxIdentificationNumber & "</TaxIdentificationNumber>")
+                        If _PData.TaxIdentificationNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<TaxIdentificationNumber>" & _PData.TaxIdentificationNumber & "</TaxIdentificationNumber>")
                     End If
 
-                    _BuildXMLContainer.LogBuilder.Append("</Producer>")
+                    _BuildXMLContainer.RequestBuilder.Append("</Producer>")
 
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</Contacts>")
+                _BuildXMLContainer.RequestBuilder.Append("</Contacts>")
             End If
 
             'PRODUCT FOR SHIPMENT UNW-IP-94E56
@@ -235,68 +235,68 @@ Friend Class UpsShipmentProcessor
             'INVOICE PRODUCT UNW-E-FEB23
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True Then
 
-                _BuildXMLContainer.LogBuilder.Append("<Product>")
-                _BuildXMLContainer.LogBuilder.Append("<FormType>01</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<Product>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>01</FormType>")
                 ' The first description is required and was checked non-empty. The second and
                 ' third are sent only when filled in, as further Description elements.
-                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
 
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.DescriptionField3 & "</Description>")
 
 
-                _BuildXMLContainer.LogBuilder.Append("<Unit>")
-                _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantity_Required & "</Number>")
-                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
-                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.TranslateProductQuantityUnitOfMeasure & "</Code>")
+                _BuildXMLContainer.RequestBuilder.Append("<Unit>")
+                _BuildXMLContainer.RequestBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantity_Required & "</Number>")
+                _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.TranslateProductQuantityUnitOfMeasure & "</Code>")
                 ' A free text unit description is sent only for OTH. For every other unit, the
                 ' translated code alone goes out.
                 If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasure_Required = _PInvoiceCommodityContentContainer.ProductQuantityUnitOfMeasures.OTH Then
-                    _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasureDescription & "</Description>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductQuantityUnitOfMeasureDescription & "</Description>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
-                _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductMonetaryValue_Required & "</Value>")
-                _BuildXMLContainer.LogBuilder.Append("</Unit>")
+                _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("<Value>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductMonetaryValue_Required & "</Value>")
+                _BuildXMLContainer.RequestBuilder.Append("</Unit>")
 
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode & "</CommodityCode>")
-                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PartNumber>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber & "</PartNumber>")
-                _BuildXMLContainer.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required & "</OriginCountryCode>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.CommodityCode & "</CommodityCode>")
+                If _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PartNumber>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductPartNumber & "</PartNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.InvoiceForm.CommodityContents_Required.ProductOriginCountryCode_Required & "</OriginCountryCode>")
 
-                _BuildXMLContainer.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.RequestBuilder.Append("</Product>")
 
             End If
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                 'NAFTA PRODUCT FOR RETURN SHIPMENT UNW-IP-2531A
-                _BuildXMLContainer.LogBuilder.Append("<Product>")
-                _BuildXMLContainer.LogBuilder.Append("<FormType>04</FormType>")
-                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 & "</Description>")
-                _BuildXMLContainer.LogBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.CommodityCode_Required & "</CommodityCode>")
-                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode & "</OriginCountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<Product>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>04</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                _BuildXMLContainer.RequestBuilder.Append("<CommodityCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.CommodityCode_Required & "</CommodityCode>")
+                If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<OriginCountryCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductOriginCountryCode & "</OriginCountryCode>")
 
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.JointProductionIndicator = True Then
                     ' Empty element: its presence alone carries the meaning, so it is written only
                     ' when the flag is True.
-                    _BuildXMLContainer.LogBuilder.Append("<JointProductionIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<JointProductionIndicator/>")
                 End If
                 'JointProductionIndicator
-                _BuildXMLContainer.LogBuilder.Append("<NetCostCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostCode_Required.ToString & "</NetCostCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<NetCostCode>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostCode_Required.ToString & "</NetCostCode>")
                 ' ValidateInternationalForms requires begin and end dates together, so testing the
                 ' begin date alone decides whether both are written.
                 If _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.HasProductNetCostDateRangeBeginBeenEntered = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<NetCostDateRange>")
-                    _BuildXMLContainer.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeBegin) & "</BeginDate>")
-                    _BuildXMLContainer.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeEnd) & "</EndDate>")
-                    _BuildXMLContainer.LogBuilder.Append("</NetCostDateRange>")
+                    _BuildXMLContainer.RequestBuilder.Append("<NetCostDateRange>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeBegin) & "</BeginDate>")
+                    _BuildXMLContainer.RequestBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductNetCostDateRangeEnd) & "</EndDate>")
+                    _BuildXMLContainer.RequestBuilder.Append("</NetCostDateRange>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("<PreferenceCriteria>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductPreferenceCriteria_Required.ToString & "</PreferenceCriteria>")
+                _BuildXMLContainer.RequestBuilder.Append("<PreferenceCriteria>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.ProductPreferenceCriteria_Required.ToString & "</PreferenceCriteria>")
                 'TR-32010
-                _BuildXMLContainer.LogBuilder.Append("<ProducerInfo>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.TranslateProducerInfo & "</ProducerInfo>")
-                _BuildXMLContainer.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.RequestBuilder.Append("<ProducerInfo>" & _ShippingTransaction.InternationalForms.NaftaCOForm.CommodityContents_Required.TranslateProducerInfo & "</ProducerInfo>")
+                _BuildXMLContainer.RequestBuilder.Append("</Product>")
 
 
             End If
@@ -305,23 +305,23 @@ Friend Class UpsShipmentProcessor
             'COMMODITY CONTENTS FOR SHIPMENT CO
             If _ShippingTransaction.InternationalForms.COForm.COFormFlag = True Then
 
-                _BuildXMLContainer.LogBuilder.Append("<Product>")
-                _BuildXMLContainer.LogBuilder.Append("<FormType>03</FormType>")
-                _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
+                _BuildXMLContainer.RequestBuilder.Append("<Product>")
+                _BuildXMLContainer.RequestBuilder.Append("<FormType>03</FormType>")
+                _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField1_Required & "</Description>")
 
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 & "</Description>")
-                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers <> "" Then _BuildXMLContainer.LogBuilder.Append("<MarksAndNumbers>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers & "</MarksAndNumbers>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                If _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers <> "" Then _BuildXMLContainer.RequestBuilder.Append("<MarksAndNumbers>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductMarksAndNumbers & "</MarksAndNumbers>")
 
-                _BuildXMLContainer.LogBuilder.Append("<NumberOfPackagesPerCommodity>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.NumberOfPackages_Required & "</NumberOfPackagesPerCommodity>")
-                _BuildXMLContainer.LogBuilder.Append("<ProductWeight>")
-                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
-                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
-                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
-                _BuildXMLContainer.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
-                _BuildXMLContainer.LogBuilder.Append("</ProductWeight>")
+                _BuildXMLContainer.RequestBuilder.Append("<NumberOfPackagesPerCommodity>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.NumberOfPackages_Required & "</NumberOfPackagesPerCommodity>")
+                _BuildXMLContainer.RequestBuilder.Append("<ProductWeight>")
+                _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
+                _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.COForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
+                _BuildXMLContainer.RequestBuilder.Append("</ProductWeight>")
 
-                _BuildXMLContainer.LogBuilder.Append("</Product>")
+                _BuildXMLContainer.RequestBuilder.Append("</Product>")
 
 
             End If
@@ -330,44 +330,44 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.SEDForm.SEDFormFlag = True Then
 
                 With _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required
-                    _BuildXMLContainer.LogBuilder.Append("<Product>")
-                    _BuildXMLContainer.LogBuilder.Append("<FormType>02</FormType>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Product>")
+                    _BuildXMLContainer.RequestBuilder.Append("<FormType>02</FormType>")
                     'DESCRIPTION
-                    _BuildXMLContainer.LogBuilder.Append("<Description>" & .DescriptionField1_Required & "</Description>")
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 & "</Description>")
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 & "</Description>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Description>" & .DescriptionField1_Required & "</Description>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField2 & "</Description>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.DescriptionField3 & "</Description>")
 
                     'WEIGHT
-                    _BuildXMLContainer.LogBuilder.Append("<ProductWeight>")
-                    _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
-                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
-                    _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
-                    _BuildXMLContainer.LogBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
-                    _BuildXMLContainer.LogBuilder.Append("</ProductWeight>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ProductWeight>")
+                    _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeightUnitOfMeasure_Required.ToString & "</Code>")
+                    _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Weight>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductWeight_Required & "</Weight>")
+                    _BuildXMLContainer.RequestBuilder.Append("</ProductWeight>")
 
-                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID <> "" Then _BuildXMLContainer.LogBuilder.Append("<VehicleID>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID & "</VehicleID>")
+                    If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID <> "" Then _BuildXMLContainer.RequestBuilder.Append("<VehicleID>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.VehicleID & "</VehicleID>")
 
 
                     'SCHEDULE B
-                    _BuildXMLContainer.LogBuilder.Append("<ScheduleB>")
-                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBNumber_Required & "</Number>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ScheduleB>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBNumber_Required & "</Number>")
 
                     'TR-16346
                     If _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required <> _PSEDCommodityContentContainer.ScheduleBUnitOfMeasures.X Then
                         ' Quantity is left out for unit X. For every other unit, the validator has
                         ' required a non-zero quantity.
-                        _BuildXMLContainer.LogBuilder.Append("<Quantity>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBQuantity & "</Quantity>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Quantity>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBQuantity & "</Quantity>")
                     End If
 
-                    _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
-                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required.ToString & "</Code>")
-                    _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
-                    _BuildXMLContainer.LogBuilder.Append("</ScheduleB>")
+                    _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ScheduleBUnitOfMeasure_Required.ToString & "</Code>")
+                    _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
+                    _BuildXMLContainer.RequestBuilder.Append("</ScheduleB>")
 
-                    _BuildXMLContainer.LogBuilder.Append("<ExportType>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.TranslateExportType & "</ExportType>")
-                    _BuildXMLContainer.LogBuilder.Append("<SEDTotalValue>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductTotalValue_Required & "</SEDTotalValue>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ExportType>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.TranslateExportType & "</ExportType>")
+                    _BuildXMLContainer.RequestBuilder.Append("<SEDTotalValue>" & _ShippingTransaction.InternationalForms.SEDForm.CommodityContents_Required.ProductTotalValue_Required & "</SEDTotalValue>")
 
-                    _BuildXMLContainer.LogBuilder.Append("</Product>")
+                    _BuildXMLContainer.RequestBuilder.Append("</Product>")
                 End With
             End If
 
@@ -379,52 +379,52 @@ Friend Class UpsShipmentProcessor
                 With _ShippingTransaction.InternationalForms.InvoiceForm
 
                     'optional fields
-                    If .InvoiceNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<InvoiceNumber>" & .InvoiceNumber & "</InvoiceNumber>")
-                    If .HasInvoiceDateBeenEntered = True Then _BuildXMLContainer.LogBuilder.Append("<InvoiceDate>" & ShippingUtilities.FormatDateCompact(.InvoiceDate) & "</InvoiceDate>")
-                    If .PurchaseOrderNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PurchaseOrderNumber>" & .PurchaseOrderNumber & "</PurchaseOrderNumber>")
-                    If .TermOfShipment <> _PInvoiceForm.TermsOfShipment.None Then _BuildXMLContainer.LogBuilder.Append("<TermsOfShipment>" & .TermOfShipment.ToString & "</TermsOfShipment>")
+                    If .InvoiceNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<InvoiceNumber>" & .InvoiceNumber & "</InvoiceNumber>")
+                    If .HasInvoiceDateBeenEntered = True Then _BuildXMLContainer.RequestBuilder.Append("<InvoiceDate>" & ShippingUtilities.FormatDateCompact(.InvoiceDate) & "</InvoiceDate>")
+                    If .PurchaseOrderNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PurchaseOrderNumber>" & .PurchaseOrderNumber & "</PurchaseOrderNumber>")
+                    If .TermOfShipment <> _PInvoiceForm.TermsOfShipment.None Then _BuildXMLContainer.RequestBuilder.Append("<TermsOfShipment>" & .TermOfShipment.ToString & "</TermsOfShipment>")
 
 
                     'REQUIRED FIELDS
-                    _BuildXMLContainer.LogBuilder.Append("<ReasonForExport>" & .ReasonForExport_Required & "</ReasonForExport>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ReasonForExport>" & .ReasonForExport_Required & "</ReasonForExport>")
 
 
                     'optional fields
-                    If .Comments <> "" Then _BuildXMLContainer.LogBuilder.Append("<Comments>" & .Comments & "</Comments>")
-                    If .DeclarationStatement <> "" Then _BuildXMLContainer.LogBuilder.Append("<DeclarationStatement>" & .DeclarationStatement & "</DeclarationStatement>")
+                    If .Comments <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Comments>" & .Comments & "</Comments>")
+                    If .DeclarationStatement <> "" Then _BuildXMLContainer.RequestBuilder.Append("<DeclarationStatement>" & .DeclarationStatement & "</DeclarationStatement>")
 
                     'optional fields
                     If .DiscountMonetaryValue <> 0 Then
                         ' A charge of zero is treated as not entered, so a zero discount or charge
                         ' cannot be sent explicitly. OtherCharges always sends its description,
                         ' even when it is empty.
-                        _BuildXMLContainer.LogBuilder.Append("<Discount>")
-                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .DiscountMonetaryValue & "</MonetaryValue>")
-                        _BuildXMLContainer.LogBuilder.Append("</Discount>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Discount>")
+                        _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & .DiscountMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.RequestBuilder.Append("</Discount>")
                     End If
 
                     If .FreightChargesMonetaryValue <> 0 Then
-                        _BuildXMLContainer.LogBuilder.Append("<FreightCharges>")
-                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .FreightChargesMonetaryValue & "</MonetaryValue>")
-                        _BuildXMLContainer.LogBuilder.Append("</FreightCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<FreightCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & .FreightChargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.RequestBuilder.Append("</FreightCharges>")
                     End If
 
                     If .InsuranceChargesMonetaryValue <> 0 Then
-                        _BuildXMLContainer.LogBuilder.Append("<InsuranceCharges>")
-                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .InsuranceChargesMonetaryValue & "</MonetaryValue>")
-                        _BuildXMLContainer.LogBuilder.Append("</InsuranceCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<InsuranceCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & .InsuranceChargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.RequestBuilder.Append("</InsuranceCharges>")
                     End If
 
                     If .OtherchargesMonetaryValue <> 0 Then
-                        _BuildXMLContainer.LogBuilder.Append("<OtherCharges>")
-                        _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & .OtherchargesMonetaryValue & "</MonetaryValue>")
-                        _BuildXMLContainer.LogBuilder.Append("<Description>" & .OtherChargesDescription & "</Description>")
-                        _BuildXMLContainer.LogBuilder.Append("</OtherCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<OtherCharges>")
+                        _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & .OtherchargesMonetaryValue & "</MonetaryValue>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Description>" & .OtherChargesDescription & "</Description>")
+                        _BuildXMLContainer.RequestBuilder.Append("</OtherCharges>")
                     End If
 
                     ' The currency code is always written for an invoice, even when none of the
                     ' charges above were sent.
-                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & .MonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CurrencyCode>" & .MonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
 
                 End With
 
@@ -435,12 +435,12 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
 
                 'BLANKET PERIOD UNW-Z-82A66
-                _BuildXMLContainer.LogBuilder.Append("<BlanketPeriod>")
+                _BuildXMLContainer.RequestBuilder.Append("<BlanketPeriod>")
                 ' ValidateInternationalForms requires both blanket dates for NAFTA CO, so both are
                 ' always written here.
-                _BuildXMLContainer.LogBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodBeginDate_Required) & "</BeginDate>")
-                _BuildXMLContainer.LogBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodEndDate_Required) & "</EndDate>")
-                _BuildXMLContainer.LogBuilder.Append("</BlanketPeriod>")
+                _BuildXMLContainer.RequestBuilder.Append("<BeginDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodBeginDate_Required) & "</BeginDate>")
+                _BuildXMLContainer.RequestBuilder.Append("<EndDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.NaftaCOForm.BlanketPeriodEndDate_Required) & "</EndDate>")
+                _BuildXMLContainer.RequestBuilder.Append("</BlanketPeriod>")
 
 
             End If
@@ -455,32 +455,32 @@ Friend Class UpsShipmentProcessor
                 ' With a CO form, the CO export date is used when entered and the SED one
                 ' otherwise. The validator guarantees that one of the two exists, and this block
                 ' replaces the SED date block below so the tag is written only once.
-                _BuildXMLContainer.LogBuilder.Append("<ExportDate>")
+                _BuildXMLContainer.RequestBuilder.Append("<ExportDate>")
                 If _ShippingTransaction.InternationalForms.COForm.HasExportDateBeenEntered = True Then
 
-                    _BuildXMLContainer.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.COForm.ExportDate_Required_Shared))
+                    _BuildXMLContainer.RequestBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.COForm.ExportDate_Required_Shared))
                 Else
                     'export date shared
-                    _BuildXMLContainer.LogBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared))
+                    _BuildXMLContainer.RequestBuilder.Append(ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared))
 
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</ExportDate>")
+                _BuildXMLContainer.RequestBuilder.Append("</ExportDate>")
 
                 'UNW-IP-DD211
                 'EXPORTING CARRIER TAG
-                _BuildXMLContainer.LogBuilder.Append("<ExportingCarrier>")
+                _BuildXMLContainer.RequestBuilder.Append("<ExportingCarrier>")
                 ' Same fallback as the export date: the CO carrier when set, otherwise the SED
                 ' carrier, one of which the validator guarantees.
                 If _ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared <> "" Then
 
-                    _BuildXMLContainer.LogBuilder.Append(_ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared)
+                    _BuildXMLContainer.RequestBuilder.Append(_ShippingTransaction.InternationalForms.COForm.ExportingCarrier_Required_Shared)
 
                 Else
                     'exporting carrier shared
-                    _BuildXMLContainer.LogBuilder.Append(_ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared)
+                    _BuildXMLContainer.RequestBuilder.Append(_ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared)
 
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</ExportingCarrier>")
+                _BuildXMLContainer.RequestBuilder.Append("</ExportingCarrier>")
 
 
             End If
@@ -491,60 +491,60 @@ Friend Class UpsShipmentProcessor
                 ' Skipped when a CO form is present, because the CO block above has already
                 ' written ExportDate and ExportingCarrier.
                 If _ShippingTransaction.InternationalForms.COForm.COFormFlag = False Then
-                    _BuildXMLContainer.LogBuilder.Append("<ExportDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared) & "</ExportDate>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ExportDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.ExportDate_Required_Shared) & "</ExportDate>")
                     'EXPORTING CARRIER
-                    _BuildXMLContainer.LogBuilder.Append("<ExportingCarrier>" & _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared & "</ExportingCarrier>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ExportingCarrier>" & _ShippingTransaction.InternationalForms.SEDForm.ExportingCarrier_Shared & "</ExportingCarrier>")
 
                 End If
                 'OPTIONAL
-                If _ShippingTransaction.InternationalForms.SEDForm.CarrierID <> "" Then _BuildXMLContainer.LogBuilder.Append("<CarrierID>" & _ShippingTransaction.InternationalForms.SEDForm.CarrierID & "</CarrierID>")
+                If _ShippingTransaction.InternationalForms.SEDForm.CarrierID <> "" Then _BuildXMLContainer.RequestBuilder.Append("<CarrierID>" & _ShippingTransaction.InternationalForms.SEDForm.CarrierID & "</CarrierID>")
                 'UNW-IP-E33E2
                 'INBOND
-                _BuildXMLContainer.LogBuilder.Append("<InBondCode>" & _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required & "</InBondCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<InBondCode>" & _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required & "</InBondCode>")
                 'UNW-Z-C9619
                 'IF INBOND IS NOT "not in bond" the ENTRY NUMBER IS REQUIRED
                 If _ShippingTransaction.InternationalForms.SEDForm.InBondCode_Required <> _PSEDForm.InBondCodes.Not_in_Bond Then
                     ' Any in-bond code other than Not_in_Bond also sends the entry number.
-                    _BuildXMLContainer.LogBuilder.Append("<EntryNumber>" & _ShippingTransaction.InternationalForms.SEDForm.EntryNumber & "</EntryNumber>")
+                    _BuildXMLContainer.RequestBuilder.Append("<EntryNumber>" & _ShippingTransaction.InternationalForms.SEDForm.EntryNumber & "</EntryNumber>")
                 End If
 
 
                 'UNW-IP-77E44
                 'POINT OF ORIGIN 
-                _BuildXMLContainer.LogBuilder.Append("<PointOfOrigin>" & _ShippingTransaction.InternationalForms.SEDForm.PointOfOrigin_Required & "</PointOfOrigin>")
+                _BuildXMLContainer.RequestBuilder.Append("<PointOfOrigin>" & _ShippingTransaction.InternationalForms.SEDForm.PointOfOrigin_Required & "</PointOfOrigin>")
 
                 'UNW-E-05314
                 'MODE OF TRANSPORT
-                _BuildXMLContainer.LogBuilder.Append("<ModeOfTransport>" & _ShippingTransaction.InternationalForms.SEDForm.TranslateModeOfTransport & "</ModeOfTransport>")
+                _BuildXMLContainer.RequestBuilder.Append("<ModeOfTransport>" & _ShippingTransaction.InternationalForms.SEDForm.TranslateModeOfTransport & "</ModeOfTransport>")
 
                 'UNW-IP-0B533
                 'PORT OF EXPORT
-                If _ShippingTransaction.InternationalForms.SEDForm.PortOfExport <> "" Then _BuildXMLContainer.LogBuilder.Append("<PortOfExport>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfExport & "</PortOfExport>")
+                If _ShippingTransaction.InternationalForms.SEDForm.PortOfExport <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PortOfExport>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfExport & "</PortOfExport>")
 
                 'UNW-IP
                 'PORT OF UNLOADING
-                If _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading <> "" Then _BuildXMLContainer.LogBuilder.Append("<PortOfUnloading>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading & "</PortOfUnloading>")
+                If _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PortOfUnloading>" & _ShippingTransaction.InternationalForms.SEDForm.PortOfUnloading & "</PortOfUnloading>")
 
                 'loading pier
-                If _ShippingTransaction.InternationalForms.SEDForm.LoadingPier <> "" Then _BuildXMLContainer.LogBuilder.Append("<LoadingPier>" & _ShippingTransaction.InternationalForms.SEDForm.LoadingPier & "</LoadingPier>")
+                If _ShippingTransaction.InternationalForms.SEDForm.LoadingPier <> "" Then _BuildXMLContainer.RequestBuilder.Append("<LoadingPier>" & _ShippingTransaction.InternationalForms.SEDForm.LoadingPier & "</LoadingPier>")
 
                 'PARTIES TO TRANSACTION UNW-IP-C7AB1
-                _BuildXMLContainer.LogBuilder.Append("<PartiesToTransaction>" & _ShippingTransaction.InternationalForms.SEDForm.TranslatePartiesToTransaction & "</PartiesToTransaction>")
+                _BuildXMLContainer.RequestBuilder.Append("<PartiesToTransaction>" & _ShippingTransaction.InternationalForms.SEDForm.TranslatePartiesToTransaction & "</PartiesToTransaction>")
 
                 'UNW-IP-87460
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.SEDForm.RoutedExportTransactionIndicator = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<RoutedExportTransactionIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<RoutedExportTransactionIndicator/>")
                 End If
 
                 'UNW-IP-99354
                 'EMPTY NODE
                 If _ShippingTransaction.InternationalForms.SEDForm.ContainerizedIndicator = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<ContainerizedIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ContainerizedIndicator/>")
                 End If
 
                 'UNW-LIC
-                _BuildXMLContainer.LogBuilder.Append("<License>")
+                _BuildXMLContainer.RequestBuilder.Append("<License>")
 
                 'UNW-Z-57F50
                 'EXCEPTION CODE OR LICENSE NUMBER AND DATE REQUIRED
@@ -552,25 +552,25 @@ Friend Class UpsShipmentProcessor
                 If _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode = _PSEDForm.LicenseExceptionCodes.None Then
                     ' Without an exception code, the license number and date are sent, and the
                     ' validator has required both. With an exception code, only the code goes out.
-                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseNumber & "</Number>")
-                    _BuildXMLContainer.LogBuilder.Append("<Date>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.LicenseDate) & "</Date>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Number>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseNumber & "</Number>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Date>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.InternationalForms.SEDForm.LicenseDate) & "</Date>")
                 Else
-                    _BuildXMLContainer.LogBuilder.Append("<ExceptionCode>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode.ToString & "</ExceptionCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ExceptionCode>" & _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode.ToString & "</ExceptionCode>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</License>")
+                _BuildXMLContainer.RequestBuilder.Append("</License>")
 
                 'UNW-IP-38BD1 ECCN NUMBER
                 Select Case _ShippingTransaction.InternationalForms.SEDForm.LicenseExceptionCode
                     ' The ECCN number is written only for these five exception codes; for all
                     ' others it is left out.
                     Case _PSEDForm.LicenseExceptionCodes.CIV, _PSEDForm.LicenseExceptionCodes.CTP, _PSEDForm.LicenseExceptionCodes.ENC, _PSEDForm.LicenseExceptionCodes.KMI, _PSEDForm.LicenseExceptionCodes.LVS
-                        _BuildXMLContainer.LogBuilder.Append("<ECCNNumber>" & _ShippingTransaction.InternationalForms.SEDForm.ECCNNumber & "</ECCNNumber>")
+                        _BuildXMLContainer.RequestBuilder.Append("<ECCNNumber>" & _ShippingTransaction.InternationalForms.SEDForm.ECCNNumber & "</ECCNNumber>")
                 End Select
 
             End If
 
             ' Closes the element opened under the same four-flag condition at the top.
-            _BuildXMLContainer.LogBuilder.Append("</InternationalForms>")
+            _BuildXMLContainer.RequestBuilder.Append("</InternationalForms>")
 
         End If
 
@@ -581,53 +581,53 @@ Friend Class UpsShipmentProcessor
 
         ' Two complete documents, each with its own XML declaration, are appended to the same
         ' buffer: first the access request with the credentials, then the shipment request.
-        ' LogBuilder is also returned to the caller as the request text.
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<AccessRequest xml:lang=""en-US"">")
-        _BuildXMLContainer.LogBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
-        _BuildXMLContainer.LogBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
-        _BuildXMLContainer.LogBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
-        _BuildXMLContainer.LogBuilder.Append("</AccessRequest>")
+        ' RequestBuilder is also returned to the caller as the request text.
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.RequestBuilder.Append("<AccessLicenseNumber>" & _AccessRequestServiceSettings.UPSAccessLicenseNumber & "</AccessLicenseNumber>")
+        _BuildXMLContainer.RequestBuilder.Append("<UserId>" & _AccessRequestServiceSettings.UPSUserID & "</UserId>")
+        _BuildXMLContainer.RequestBuilder.Append("<Password>" & _AccessRequestServiceSettings.UPSPassword & "</Password>")
+        _BuildXMLContainer.RequestBuilder.Append("</AccessRequest>")
 
-        _BuildXMLContainer.LogBuilder.Append("<?xml version=""1.0""?>")
-        _BuildXMLContainer.LogBuilder.Append("<ShipmentConfirmRequest xml:lang=""en-US"">")
-        _BuildXMLContainer.LogBuilder.Append("<Request>")
-        _BuildXMLContainer.LogBuilder.Append("<TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
-        _BuildXMLContainer.LogBuilder.Append("</TransactionReference>")
-        _BuildXMLContainer.LogBuilder.Append("<RequestAction>ShipConfirm</RequestAction>")
+        _BuildXMLContainer.RequestBuilder.Append("<?xml version=""1.0""?>")
+        _BuildXMLContainer.RequestBuilder.Append("<ShipmentConfirmRequest xml:lang=""en-US"">")
+        _BuildXMLContainer.RequestBuilder.Append("<Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<XpciVersion>1.0001</XpciVersion>")
+        _BuildXMLContainer.RequestBuilder.Append("</TransactionReference>")
+        _BuildXMLContainer.RequestBuilder.Append("<RequestAction>ShipConfirm</RequestAction>")
         ' AddressValidationFlag switches the carrier between validating and not validating the
         ' address. Nothing else in this request changes with it.
         If _ShippingTransaction.AddressValidationFlag = True Then
-            _BuildXMLContainer.LogBuilder.Append("<RequestOption>validate</RequestOption>")
+            _BuildXMLContainer.RequestBuilder.Append("<RequestOption>validate</RequestOption>")
         Else
-            _BuildXMLContainer.LogBuilder.Append("<RequestOption>nonvalidate</RequestOption>")
+            _BuildXMLContainer.RequestBuilder.Append("<RequestOption>nonvalidate</RequestOption>")
         End If
-        _BuildXMLContainer.LogBuilder.Append("</Request>")
-        _BuildXMLContainer.LogBuilder.Append("<LabelSpecification>")
-        _BuildXMLContainer.LogBuilder.Append("<LabelPrintMethod>")
-        _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
-        _BuildXMLContainer.LogBuilder.Append("</LabelPrintMethod>")
+        _BuildXMLContainer.RequestBuilder.Append("</Request>")
+        _BuildXMLContainer.RequestBuilder.Append("<LabelSpecification>")
+        _BuildXMLContainer.RequestBuilder.Append("<LabelPrintMethod>")
+        _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
+        _BuildXMLContainer.RequestBuilder.Append("</LabelPrintMethod>")
         ' EPL and SPL get a fixed 4 by 6 stock size. Every other format gets the user agent and an
         ' image format instead, and the same LabelFormat name is used as both print method and
         ' image code.
         If _ShippingTransaction.LabelFormat = UPSShippingService.LabelFormats.EPL OrElse _ShippingTransaction.LabelFormat = UPSShippingService.LabelFormats.SPL Then
-            _BuildXMLContainer.LogBuilder.Append("<LabelStockSize>")
-            _BuildXMLContainer.LogBuilder.Append("<Height>4</Height>")
-            _BuildXMLContainer.LogBuilder.Append("<Width>6</Width>")
-            _BuildXMLContainer.LogBuilder.Append("</LabelStockSize>")
+            _BuildXMLContainer.RequestBuilder.Append("<LabelStockSize>")
+            _BuildXMLContainer.RequestBuilder.Append("<Height>4</Height>")
+            _BuildXMLContainer.RequestBuilder.Append("<Width>6</Width>")
+            _BuildXMLContainer.RequestBuilder.Append("</LabelStockSize>")
         Else
             ' ProcessShipConfirm rejects GIF with an empty user agent. Other formats on this
             ' branch pass through with whatever the transaction holds.
-            _BuildXMLContainer.LogBuilder.Append("<HTTPUserAgent>" & _ShippingTransaction.HTTPUserAgent & "</HTTPUserAgent>")
+            _BuildXMLContainer.RequestBuilder.Append("<HTTPUserAgent>" & _ShippingTransaction.HTTPUserAgent & "</HTTPUserAgent>")
 
-            _BuildXMLContainer.LogBuilder.Append("<LabelImageFormat>")
-            _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
-            _BuildXMLContainer.LogBuilder.Append("</LabelImageFormat>")
+            _BuildXMLContainer.RequestBuilder.Append("<LabelImageFormat>")
+            _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.LabelFormat.ToString & "</Code>")
+            _BuildXMLContainer.RequestBuilder.Append("</LabelImageFormat>")
         End If
 
-        _BuildXMLContainer.LogBuilder.Append("</LabelSpecification>")
-        _BuildXMLContainer.LogBuilder.Append("<Shipment>")
+        _BuildXMLContainer.RequestBuilder.Append("</LabelSpecification>")
+        _BuildXMLContainer.RequestBuilder.Append("<Shipment>")
 
         'optional
         'negotiated rates
@@ -636,9 +636,9 @@ Friend Class UpsShipmentProcessor
 
             ' Only the indicator is sent. The negotiated total is read back in
             ' BuildConfirmResponseObject and BuildAcceptResponseObject when the reply contains it.
-            _BuildXMLContainer.LogBuilder.Append("<RateInformation>")
-            _BuildXMLContainer.LogBuilder.Append("<NegotiatedRatesIndicator/>")
-            _BuildXMLContainer.LogBuilder.Append("</RateInformation>")
+            _BuildXMLContainer.RequestBuilder.Append("<RateInformation>")
+            _BuildXMLContainer.RequestBuilder.Append("<NegotiatedRatesIndicator/>")
+            _BuildXMLContainer.RequestBuilder.Append("</RateInformation>")
 
 
         End If
@@ -648,9 +648,9 @@ Friend Class UpsShipmentProcessor
 
             ' The return service code goes into the request as is. Its validity depends on
             ' ValidateReturnServiceInformation and ValidateEmailNotifications.
-            _BuildXMLContainer.LogBuilder.Append("<ReturnService>")
-            _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode & "</Code>")
-            _BuildXMLContainer.LogBuilder.Append("</ReturnService>")
+            _BuildXMLContainer.RequestBuilder.Append("<ReturnService>")
+            _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode & "</Code>")
+            _BuildXMLContainer.RequestBuilder.Append("</ReturnService>")
 
         End If
 
@@ -658,62 +658,62 @@ Friend Class UpsShipmentProcessor
         'OPTIONAL SHIPMENT DESCRIPTION
         'CHECKED
         If _ShippingTransaction.InternationalAttributes.ShipmentDescription <> "" Then
-            _BuildXMLContainer.LogBuilder.Append("<Description>" & _ShippingTransaction.InternationalAttributes.ShipmentDescription & "</Description>")
+            _BuildXMLContainer.RequestBuilder.Append("<Description>" & _ShippingTransaction.InternationalAttributes.ShipmentDescription & "</Description>")
         End If
 
         If _ShippingTransaction.InternationalAttributes.DocumentsOnlyFlag = True Then
-            _BuildXMLContainer.LogBuilder.Append("<DocumentsOnly/>")
+            _BuildXMLContainer.RequestBuilder.Append("<DocumentsOnly/>")
         End If
 
         'Write the shipper information to memory
         '-------------------------------------
         With _ShippingTransaction.ShipperInformation_Required
-            _BuildXMLContainer.LogBuilder.Append("<Shipper>")
-            _BuildXMLContainer.LogBuilder.Append("<Name>" & .CompanyOrName_Required & "</Name>")
-            If .AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
-            If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-            If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
-            If .TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
-            If .EmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & .EmailAddress & "</EMailAddress>")
+            _BuildXMLContainer.RequestBuilder.Append("<Shipper>")
+            _BuildXMLContainer.RequestBuilder.Append("<Name>" & .CompanyOrName_Required & "</Name>")
+            If .AttentionTo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+            If .PhoneNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+            If .FaxNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+            If .TaxIDNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
+            If .EmailAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<EMailAddress>" & .EmailAddress & "</EMailAddress>")
 
-            _BuildXMLContainer.LogBuilder.Append("<ShipperNumber>" & .UPSAccountNumber_Required & "</ShipperNumber>")
-            _BuildXMLContainer.LogBuilder.Append("<Address>")
-            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-            _BuildXMLContainer.LogBuilder.Append("<City>" & .City_Required & "</City>")
-            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
-            _BuildXMLContainer.LogBuilder.Append("</Address>")
-            _BuildXMLContainer.LogBuilder.Append("</Shipper>")
+            _BuildXMLContainer.RequestBuilder.Append("<ShipperNumber>" & .UPSAccountNumber_Required & "</ShipperNumber>")
+            _BuildXMLContainer.RequestBuilder.Append("<Address>")
+            _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+            If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+            _BuildXMLContainer.RequestBuilder.Append("<City>" & .City_Required & "</City>")
+            If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+            If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
+            _BuildXMLContainer.RequestBuilder.Append("</Address>")
+            _BuildXMLContainer.RequestBuilder.Append("</Shipper>")
         End With
 
         'Write the Ship To information to memory
         '-----------------------------------------
         With _ShippingTransaction.ConsigneeInformation
-            _BuildXMLContainer.LogBuilder.Append("<ShipTo>")
-            If .LocationID <> "" Then _BuildXMLContainer.LogBuilder.Append("<LocationID>" & .LocationID & "</LocationID>")
-            _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
-            If .AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
-            If .TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
-            If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-            If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
-            If .EmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<EmailAddress>" & .EmailAddress & "</EmailAddress>")
-            _BuildXMLContainer.LogBuilder.Append("<Address>")
-            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
-            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-            If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
-            _BuildXMLContainer.LogBuilder.Append("<City>" & .City & "</City>")
-            If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-            If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+            _BuildXMLContainer.RequestBuilder.Append("<ShipTo>")
+            If .LocationID <> "" Then _BuildXMLContainer.RequestBuilder.Append("<LocationID>" & .LocationID & "</LocationID>")
+            _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & .CompanyOrName_Required & "</CompanyName>")
+            If .AttentionTo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+            If .TaxIDNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<TaxIdentificationNumber>" & .TaxIDNumber & "</TaxIdentificationNumber>")
+            If .PhoneNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+            If .FaxNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+            If .EmailAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<EmailAddress>" & .EmailAddress & "</EmailAddress>")
+            _BuildXMLContainer.RequestBuilder.Append("<Address>")
+            _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress_Required & "</AddressLine1>")
+            If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+            If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+            _BuildXMLContainer.RequestBuilder.Append("<City>" & .City & "</City>")
+            If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+            If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
 
             ' ResidentialAddress is an empty element and has to stay inside Address.
-            If .ResidentialFlag = True Then _BuildXMLContainer.LogBuilder.Append("<ResidentialAddress/>")
+            If .ResidentialFlag = True Then _BuildXMLContainer.RequestBuilder.Append("<ResidentialAddress/>")
 
-            _BuildXMLContainer.LogBuilder.Append("</Address>")
-            _BuildXMLContainer.LogBuilder.Append("</ShipTo>")
+            _BuildXMLContainer.RequestBuilder.Append("</Address>")
+            _BuildXMLContainer.RequestBuilder.Append("</ShipTo>")
         End With
 
         'OPTIONAL SHIP FROM (CUSTOMER) CONTAINER
@@ -724,24 +724,24 @@ Friend Class UpsShipmentProcessor
             With _ShippingTransaction.AlternateShipFromInformation
                 ' Only written when the alternate ship-from is flagged. A return service requires
                 ' it, and its country then decides the service code.
-                _BuildXMLContainer.LogBuilder.Append("<ShipFrom>")
-                _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & .CompanyOrName & "</CompanyName>")
-                If _ShippingTransaction.AlternateShipFromInformation.AttentionTo <> "" Then _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
+                _BuildXMLContainer.RequestBuilder.Append("<ShipFrom>")
+                _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & .CompanyOrName & "</CompanyName>")
+                If _ShippingTransaction.AlternateShipFromInformation.AttentionTo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AttentionName>" & .AttentionTo & "</AttentionName>")
 
-                If .PhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
-                If .FaxNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
+                If .PhoneNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & .PhoneNumber & "</PhoneNumber>")
+                If .FaxNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FaxNumber>" & .FaxNumber & "</FaxNumber>")
 
-                _BuildXMLContainer.LogBuilder.Append("<Address>")
-                _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & .StreetAddress & "</AddressLine1>")
-                If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
-                If .Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
+                _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & .StreetAddress & "</AddressLine1>")
+                If .RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & .RoomFloorOrSuite & "</AddressLine2>")
+                If .Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & .Department & "</AddressLine3>")
 
-                _BuildXMLContainer.LogBuilder.Append("<City>" & .City & "</City>")
-                If .StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
-                If .PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
-                _BuildXMLContainer.LogBuilder.Append("</Address>")
-                _BuildXMLContainer.LogBuilder.Append("</ShipFrom>")
+                _BuildXMLContainer.RequestBuilder.Append("<City>" & .City & "</City>")
+                If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
+                If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                _BuildXMLContainer.RequestBuilder.Append("</ShipFrom>")
             End With
         End If
 
@@ -750,13 +750,13 @@ Friend Class UpsShipmentProcessor
 
             ' SoldTo is written for a NAFTA CO or an invoice form, matching the forms for which
             ' SanitizeShippingTransaction cleans the sold-to fields.
-            _BuildXMLContainer.LogBuilder.Append("<SoldTo>")
+            _BuildXMLContainer.RequestBuilder.Append("<SoldTo>")
 
             If _ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True Then
                 ' The option is only sent for NAFTA CO. For an invoice alone, the option is
                 ' ignored and the full details below are always written.
                 If _ShippingTransaction.InternationalForms.SoldToObject.SoldToOption <> _PSoldToContainer.SoldToOptions.None Then
-                    _BuildXMLContainer.LogBuilder.Append("<Option>" & _ShippingTransaction.InternationalForms.SoldToObject.GetSoldToCode() & "</Option>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Option>" & _ShippingTransaction.InternationalForms.SoldToObject.GetSoldToCode() & "</Option>")
                 End If
             End If
 
@@ -765,187 +765,187 @@ Friend Class UpsShipmentProcessor
             ' details are both written.
             If _ShippingTransaction.InternationalForms.InvoiceForm.InvoiceFormFlag = True OrElse (_ShippingTransaction.InternationalForms.NaftaCOForm.NaftaCOFormFlag = True AndAlso _ShippingTransaction.InternationalForms.SoldToObject.SoldToOption = _PSoldToContainer.SoldToOptions.None) Then
 
-                _BuildXMLContainer.LogBuilder.Append("<CompanyName>" & _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName & "</CompanyName>")
-                _BuildXMLContainer.LogBuilder.Append("<AttentionName>" & _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo & "</AttentionName>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<TaxIdentificationNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber & "</TaxIdentificationNumber>")
-                _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber & "</PhoneNumber>")
-                _BuildXMLContainer.LogBuilder.Append("<Address>")
-                _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress & "</AddressLine1>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite & "</AddressLine2>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.Department <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.InternationalForms.SoldToObject.Department & "</AddressLine3>")
-                _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.InternationalForms.SoldToObject.City & "</City>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode & "</StateProvinceCode>")
-                If _ShippingTransaction.InternationalForms.SoldToObject.PostalCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.InternationalForms.SoldToObject.PostalCode & "</PostalCode>")
-                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.InternationalForms.SoldToObject.CountryCode & "</CountryCode>")
-                _BuildXMLContainer.LogBuilder.Append("</Address>")
+                _BuildXMLContainer.RequestBuilder.Append("<CompanyName>" & _ShippingTransaction.InternationalForms.SoldToObject.CompanyOrName & "</CompanyName>")
+                _BuildXMLContainer.RequestBuilder.Append("<AttentionName>" & _ShippingTransaction.InternationalForms.SoldToObject.AttentionTo & "</AttentionName>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<TaxIdentificationNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.TaxIDNumber & "</TaxIdentificationNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & _ShippingTransaction.InternationalForms.SoldToObject.PhoneNumber & "</PhoneNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & _ShippingTransaction.InternationalForms.SoldToObject.StreetAddress & "</AddressLine1>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & _ShippingTransaction.InternationalForms.SoldToObject.RoomFloorOrSuite & "</AddressLine2>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.Department <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & _ShippingTransaction.InternationalForms.SoldToObject.Department & "</AddressLine3>")
+                _BuildXMLContainer.RequestBuilder.Append("<City>" & _ShippingTransaction.InternationalForms.SoldToObject.City & "</City>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.InternationalForms.SoldToObject.StateProvinceCode & "</StateProvinceCode>")
+                If _ShippingTransaction.InternationalForms.SoldToObject.PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.InternationalForms.SoldToObject.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.InternationalForms.SoldToObject.CountryCode & "</CountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("</Address>")
             End If
 
-            _BuildXMLContainer.LogBuilder.Append("</SoldTo>")
+            _BuildXMLContainer.RequestBuilder.Append("</SoldTo>")
 
         End If
 
         'PAYMENT INFORMATION
         'BEGIN SHIPMENT PAYMENT INFO, NODE 3, CONTAINS ITEMIZED CHARGES TAG <ShipmentCharge>
-        _BuildXMLContainer.LogBuilder.Append("<ItemizedPaymentInformation>")
+        _BuildXMLContainer.RequestBuilder.Append("<ItemizedPaymentInformation>")
 
         'Add the shipment charges to memory (whoever is paying for these charges is found below)
         '-----------------------------------------------------------------
         ' Transportation Charges
-        _BuildXMLContainer.LogBuilder.Append("<ShipmentCharge>")
-        _BuildXMLContainer.LogBuilder.Append("<Type>01</Type>")
+        _BuildXMLContainer.RequestBuilder.Append("<ShipmentCharge>")
+        _BuildXMLContainer.RequestBuilder.Append("<Type>01</Type>")
 
         Select Case _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.TransportationChargesPaymentOption
             Case _TransportationPaymentContainer.TransportationPaymentOptions.Prepaid 'Billing
                 'Indicates that the transportation charges are to be paid by the shipper
 
-                _BuildXMLContainer.LogBuilder.Append("<BillShipper>")
+                _BuildXMLContainer.RequestBuilder.Append("<BillShipper>")
 
                 If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillShippersUPSAccountNumber Then
 
                     ' Billing the shipper's account reuses the shipper number written in the
                     ' Shipper block; no separate account field is read.
-                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
+                    _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
                 Else
                     'BILL TO CREDIT CARD SECTION
-                    _BuildXMLContainer.LogBuilder.Append("<CreditCard>")
-                    _BuildXMLContainer.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
-                    _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CreditCard>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
                     ' The expiration date is sent as month and year only, through FormatMonthYear.
                     ' ValidateCreditCardInformation has checked that a date was entered.
-                    _BuildXMLContainer.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
-                    If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
+                    If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
                     'BillShipper Address must be supplied for verification.
                     If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.MinimalFieldsUsed = True Then
                         ' The billing address is sent only when MinimalFieldsUsed is True.
                         ' Otherwise the card goes out with number, type, expiry and the optional
                         ' security code alone.
-                        _BuildXMLContainer.LogBuilder.Append("<Address>")
-                        _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
-                        _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
-                        _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
-                        _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
-                        _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
-                        _BuildXMLContainer.LogBuilder.Append("</Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                        _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
+                        _BuildXMLContainer.RequestBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
+                        _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("</Address>")
                     End If
-                    _BuildXMLContainer.LogBuilder.Append("</CreditCard>")
+                    _BuildXMLContainer.RequestBuilder.Append("</CreditCard>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</BillShipper>")
+                _BuildXMLContainer.RequestBuilder.Append("</BillShipper>")
             Case _TransportationPaymentContainer.TransportationPaymentOptions.BillReceiver 'Consignee Billed
 
-                _BuildXMLContainer.LogBuilder.Append("<BillReceiver>")
-                _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                _BuildXMLContainer.LogBuilder.Append("<Address>")
-                _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
-                _BuildXMLContainer.LogBuilder.Append("</Address>")
-                _BuildXMLContainer.LogBuilder.Append("</BillReceiver>")
+                _BuildXMLContainer.RequestBuilder.Append("<BillReceiver>")
+                _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                _BuildXMLContainer.RequestBuilder.Append("</BillReceiver>")
 
 
 
             Case _TransportationPaymentContainer.TransportationPaymentOptions.BillThirdPartyShipper 'Bill Thirdparty
-                _BuildXMLContainer.LogBuilder.Append("<BillThirdParty>")
-                _BuildXMLContainer.LogBuilder.Append("<BillThirdPartyShipper>")
-                _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                _BuildXMLContainer.LogBuilder.Append("<ThirdParty>")
-                _BuildXMLContainer.LogBuilder.Append("<Address>")
-                _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.PostalCode & "</PostalCode>")
-                _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode.ToString & "</CountryCode>")
-                _BuildXMLContainer.LogBuilder.Append("</Address>")
-                _BuildXMLContainer.LogBuilder.Append("</ThirdParty>")
-                _BuildXMLContainer.LogBuilder.Append("</BillThirdPartyShipper>")
-                _BuildXMLContainer.LogBuilder.Append("</BillThirdParty>")
+                _BuildXMLContainer.RequestBuilder.Append("<BillThirdParty>")
+                _BuildXMLContainer.RequestBuilder.Append("<BillThirdPartyShipper>")
+                _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<ThirdParty>")
+                _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.PostalCode & "</PostalCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                _BuildXMLContainer.RequestBuilder.Append("</ThirdParty>")
+                _BuildXMLContainer.RequestBuilder.Append("</BillThirdPartyShipper>")
+                _BuildXMLContainer.RequestBuilder.Append("</BillThirdParty>")
 
             ' Any transportation option not listed above is sent as ConsigneeBilled.
             Case Else
-                _BuildXMLContainer.LogBuilder.Append("<ConsigneeBilled />")
+                _BuildXMLContainer.RequestBuilder.Append("<ConsigneeBilled />")
         End Select
 
-        _BuildXMLContainer.LogBuilder.Append("</ShipmentCharge>")
+        _BuildXMLContainer.RequestBuilder.Append("</ShipmentCharge>")
 
 
         'Duties and taxes shipment charge
         If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.DutiesAndTaxesPaymentOption <> _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.None Then
             ' A duties and taxes charge is written only when a payer was chosen. The
             ' transportation charge above is always written.
-            _BuildXMLContainer.LogBuilder.Append("<ShipmentCharge>")
+            _BuildXMLContainer.RequestBuilder.Append("<ShipmentCharge>")
 
-            _BuildXMLContainer.LogBuilder.Append("<Type>02</Type>")
+            _BuildXMLContainer.RequestBuilder.Append("<Type>02</Type>")
 
 
             Select Case _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.DutiesAndTaxesPaymentOption
 
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.Prepaid
                     'Indicates that the duties and taxes charges are to be paid by the shipper (which is sent BY the shipper)
-                    _BuildXMLContainer.LogBuilder.Append("<BillShipper>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BillShipper>")
 
                     If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.PrePaidBillingOption = _PPrePaidContainer.PrePaidBillingOptions.BillShippersUPSAccountNumber Then
 
-                        _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
+                        _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipperInformation_Required.UPSAccountNumber_Required & "</AccountNumber>")
 
                     Else
-                        _BuildXMLContainer.LogBuilder.Append("<CreditCard>")
-                        _BuildXMLContainer.LogBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
-                        _BuildXMLContainer.LogBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
-                        _BuildXMLContainer.LogBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
-                        If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.LogBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
+                        _BuildXMLContainer.RequestBuilder.Append("<CreditCard>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Type>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.GetCardTypeCode() & "</Type>")
+                        _BuildXMLContainer.RequestBuilder.Append("<Number>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardNumber_Required & "</Number>")
+                        _BuildXMLContainer.RequestBuilder.Append("<ExpirationDate>" & ShippingUtilities.FormatMonthYear(_ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardExpirationDate_Required) & "</ExpirationDate>")
+                        If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<SecurityCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.CreditCardSecurityCode & "</SecurityCode>")
 
                         'Address must be supplied for this field
                         If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.MinimalFieldsUsed = True Then
-                            _BuildXMLContainer.LogBuilder.Append("<Address>")
-                            _BuildXMLContainer.LogBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
-                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
-                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.LogBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
-                            _BuildXMLContainer.LogBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
-                            _BuildXMLContainer.LogBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
-                            _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
-                            _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
-                            _BuildXMLContainer.LogBuilder.Append("</Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                            _BuildXMLContainer.RequestBuilder.Append("<AddressLine1>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStreetAddress & "</AddressLine1>")
+                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine2>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingRoomFloorOrSuite & "</AddressLine2>")
+                            If _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment <> "" Then _BuildXMLContainer.RequestBuilder.Append("<AddressLine3>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingDepartment & "</AddressLine3>")
+                            _BuildXMLContainer.RequestBuilder.Append("<City>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCity & "</City>")
+                            _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingStateProvinceCode & "</StateProvinceCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingPostalCode & "</PostalCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.PrepaidBillingInformation.BillShipperCreditCard.BillingCountryCode & "</CountryCode>")
+                            _BuildXMLContainer.RequestBuilder.Append("</Address>")
                         End If
 
-                        _BuildXMLContainer.LogBuilder.Append("</CreditCard>")
+                        _BuildXMLContainer.RequestBuilder.Append("</CreditCard>")
 
                     End If
 
-                    _BuildXMLContainer.LogBuilder.Append("</BillShipper>")
+                    _BuildXMLContainer.RequestBuilder.Append("</BillShipper>")
 
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.BillReceiver
 
-                    _BuildXMLContainer.LogBuilder.Append("<BillReceiver>")
-                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                    _BuildXMLContainer.LogBuilder.Append("<Address>")
-                    _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
-                    _BuildXMLContainer.LogBuilder.Append("</Address>")
-                    _BuildXMLContainer.LogBuilder.Append("</BillReceiver>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BillReceiver>")
+                    _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                    _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.BillReceiverBillingInformation.PostalCode & "</PostalCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                    _BuildXMLContainer.RequestBuilder.Append("</BillReceiver>")
 
 
                     'CONSIGNEE BILLED DOES NOT APPLY TO DUTIES AND TAXES ON A UPS RESPONSE (NONE AVAILABLE)
                 Case _DutyTaxesPaymentContainer.DutiesAndTaxesPaymentOptions.BillThirdPartyConsignee
                     'Indicates that the duties and taxes charges are to be paid by a third party (which is found in the following group of information and sent BY the shipper)
-                    _BuildXMLContainer.LogBuilder.Append("<BillThirdParty>")
-                    _BuildXMLContainer.LogBuilder.Append("<BillThirdPartyConsignee>")
-                    _BuildXMLContainer.LogBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.UPSAccountNumber & "</AccountNumber>")
-                    _BuildXMLContainer.LogBuilder.Append("<ThirdParty>")
-                    _BuildXMLContainer.LogBuilder.Append("<Address>")
-                    _BuildXMLContainer.LogBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.PostalCode & "</PostalCode>")
-                    _BuildXMLContainer.LogBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode.ToString & "</CountryCode>")
-                    _BuildXMLContainer.LogBuilder.Append("</Address>")
-                    _BuildXMLContainer.LogBuilder.Append("</ThirdParty>")
-                    _BuildXMLContainer.LogBuilder.Append("</BillThirdPartyConsignee>")
-                    _BuildXMLContainer.LogBuilder.Append("</BillThirdParty>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BillThirdParty>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BillThirdPartyConsignee>")
+                    _BuildXMLContainer.RequestBuilder.Append("<AccountNumber>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.UPSAccountNumber & "</AccountNumber>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ThirdParty>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Address>")
+                    _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.PostalCode & "</PostalCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode.ToString & "</CountryCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("</Address>")
+                    _BuildXMLContainer.RequestBuilder.Append("</ThirdParty>")
+                    _BuildXMLContainer.RequestBuilder.Append("</BillThirdPartyConsignee>")
+                    _BuildXMLContainer.RequestBuilder.Append("</BillThirdParty>")
             End Select
 
-            _BuildXMLContainer.LogBuilder.Append("</ShipmentCharge>")
+            _BuildXMLContainer.RequestBuilder.Append("</ShipmentCharge>")
         End If
 
         ' The split duty/VAT indicator belongs inside ItemizedPaymentInformation, after the
         ' charges, so it must stay before the closing tag below.
         If _ShippingTransaction.ShipmentPaymentInformation.SplitDutyVATFlag = True Then
 
-            _BuildXMLContainer.LogBuilder.Append("<SplitDutyVATIndicator />")
+            _BuildXMLContainer.RequestBuilder.Append("<SplitDutyVATIndicator />")
         End If
 
-        _BuildXMLContainer.LogBuilder.Append("</ItemizedPaymentInformation>")
+        _BuildXMLContainer.RequestBuilder.Append("</ItemizedPaymentInformation>")
 
 
         '************************************
@@ -953,7 +953,7 @@ Friend Class UpsShipmentProcessor
         '***********************************
         If _ShippingTransaction.GoodsNotInFreeCirculationFlag = True Then
 
-            _BuildXMLContainer.LogBuilder.Append("<GoodsNotInFreeCirculationIndicator />")
+            _BuildXMLContainer.RequestBuilder.Append("<GoodsNotInFreeCirculationIndicator />")
 
         End If
 
@@ -963,50 +963,50 @@ Friend Class UpsShipmentProcessor
         If _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue <> "" Then
             ' A reference is written only when its value is non-empty. A code without a value is
             ' silently left out.
-            _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
+            _BuildXMLContainer.RequestBuilder.Append("<ReferenceNumber>")
             ' The bar code indicator goes first inside ReferenceNumber.
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.ShipmentReferenceField1 Then
-                _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
+                _BuildXMLContainer.RequestBuilder.Append("<BarCodeIndicator/>")
             End If
-            _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue & "</Value>")
+            _BuildXMLContainer.RequestBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberValue & "</Value>")
             'CODE OPTION
             If _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode <> "" Then
-                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode & "</Code>")
+                _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField1.ReferenceNumberCode & "</Code>")
             End If
-            _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
+            _BuildXMLContainer.RequestBuilder.Append("</ReferenceNumber>")
         End If
 
         'SHIPMENT REF2
         If _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue <> "" Then
-            _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
+            _BuildXMLContainer.RequestBuilder.Append("<ReferenceNumber>")
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.ShipmentReferenceField2 Then
-                _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
+                _BuildXMLContainer.RequestBuilder.Append("<BarCodeIndicator/>")
             End If
-            _BuildXMLContainer.LogBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue & "</Value>")
+            _BuildXMLContainer.RequestBuilder.Append("<Value>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberValue & "</Value>")
 
             'CODE OPTION
             If _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode <> "" Then
-                _BuildXMLContainer.LogBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode & "</Code>")
+                _BuildXMLContainer.RequestBuilder.Append("<Code>" & _ShippingTransaction.ShipmentReferenceField2.ReferenceNumberCode & "</Code>")
             End If
-            _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
+            _BuildXMLContainer.RequestBuilder.Append("</ReferenceNumber>")
         End If
 
         'Service of this shipment
-        _BuildXMLContainer.LogBuilder.Append("<Service>")
+        _BuildXMLContainer.RequestBuilder.Append("<Service>")
         ' ValidatedServiceCode comes from GetShippingServiceCode and is never empty here, since an
         ' empty code stops the confirm before the request is built.
-        _BuildXMLContainer.LogBuilder.Append("<Code>" & ValidatedServiceCode & "</Code>")
-        _BuildXMLContainer.LogBuilder.Append("</Service>")
+        _BuildXMLContainer.RequestBuilder.Append("<Code>" & ValidatedServiceCode & "</Code>")
+        _BuildXMLContainer.RequestBuilder.Append("</Service>")
 
         'GRAND TOTAL VALUE
         If _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly <> 0 Then
             'GRAND TOTAL VALUE
-            _BuildXMLContainer.LogBuilder.Append("<InvoiceLineTotal>")
+            _BuildXMLContainer.RequestBuilder.Append("<InvoiceLineTotal>")
             'CURRENCY CODE
-            _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.InvoiceLineCurrencyCode_USOriginOnly.ToString & "</CurrencyCode>")
+            _BuildXMLContainer.RequestBuilder.Append("<CurrencyCode>" & _ShippingTransaction.InvoiceLineCurrencyCode_USOriginOnly.ToString & "</CurrencyCode>")
             'MONETARY VALUE
-            _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly & "</MonetaryValue>")
-            _BuildXMLContainer.LogBuilder.Append("</InvoiceLineTotal>")
+            _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & _ShippingTransaction.InvoiceLineMonetaryValue_USOriginOnly & "</MonetaryValue>")
+            _BuildXMLContainer.RequestBuilder.Append("</InvoiceLineTotal>")
 
         End If
 
@@ -1025,52 +1025,52 @@ Friend Class UpsShipmentProcessor
             ' Keep this condition in step with the blocks written inside it. It includes all four
             ' form flags, so InternationalForms is only ever written inside
             ' ShipmentServiceOptions.
-            _BuildXMLContainer.LogBuilder.Append("<ShipmentServiceOptions>")
+            _BuildXMLContainer.RequestBuilder.Append("<ShipmentServiceOptions>")
             'MUST ALWAYS WRITE INTERNATIONALFORM SECTION
             PopulateInternationalForms(_ShippingTransaction, _BuildXMLContainer)
 
             'SHIPMENT TAG FLAGS (NODE 2)
             'Is this a saturday delivery item
             If _ShippingTransaction.ShipmentServiceOptions.SaturdayDeliveryFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<SaturdayDelivery/>") 'Disclaimer Section 4.5
+                _BuildXMLContainer.RequestBuilder.Append("<SaturdayDelivery/>") 'Disclaimer Section 4.5
             End If
 
             If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.OnCallAirFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<OnCallAir>")
-                _BuildXMLContainer.LogBuilder.Append("<PickupDetails>")
+                _BuildXMLContainer.RequestBuilder.Append("<OnCallAir>")
+                _BuildXMLContainer.RequestBuilder.Append("<PickupDetails>")
                 'PICKUPDATE IS OPTIONAL ONLY THE REST OF THE TAGS ARE REQUIRED
                 If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.HasPickUpDateBeenEntered = True Then
                     ' ValidateOnCallAirInformation rejects a missing pickup date, so on the
                     ' confirm path this test always passes and PickupDate is always written.
-                    _BuildXMLContainer.LogBuilder.Append("<PickupDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpDate_Required) & "</PickupDate>")
+                    _BuildXMLContainer.RequestBuilder.Append("<PickupDate>" & ShippingUtilities.FormatDateCompact(_ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpDate_Required) & "</PickupDate>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("<EarliestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.EarliestTimeReady_Required & "</EarliestTimeReady>")
-                _BuildXMLContainer.LogBuilder.Append("<LatestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.LatestTimeReady_Required & "</LatestTimeReady>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom <> "" Then _BuildXMLContainer.LogBuilder.Append("<SuiteRoomID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom & "</SuiteRoomID>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor <> "" Then _BuildXMLContainer.LogBuilder.Append("<FloorID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor & "</FloorID>")
-                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation <> "" Then _BuildXMLContainer.LogBuilder.Append("<Location>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation & "</Location>")
-                _BuildXMLContainer.LogBuilder.Append("<ContactInfo>")
-                _BuildXMLContainer.LogBuilder.Append("<Name>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactName_Required & "</Name>")
-                _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactPhoneNumber_Required & "</PhoneNumber>")
-                _BuildXMLContainer.LogBuilder.Append("</ContactInfo>")
-                _BuildXMLContainer.LogBuilder.Append("</PickupDetails>")
-                _BuildXMLContainer.LogBuilder.Append("</OnCallAir>")
+                _BuildXMLContainer.RequestBuilder.Append("<EarliestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.EarliestTimeReady_Required & "</EarliestTimeReady>")
+                _BuildXMLContainer.RequestBuilder.Append("<LatestTimeReady>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.LatestTimeReady_Required & "</LatestTimeReady>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom <> "" Then _BuildXMLContainer.RequestBuilder.Append("<SuiteRoomID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpSuiteRoom & "</SuiteRoomID>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FloorID>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpFloor & "</FloorID>")
+                If _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Location>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.PickUpLocation & "</Location>")
+                _BuildXMLContainer.RequestBuilder.Append("<ContactInfo>")
+                _BuildXMLContainer.RequestBuilder.Append("<Name>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactName_Required & "</Name>")
+                _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & _ShippingTransaction.ShipmentServiceOptions.OnCallAirInformation.ContactPhoneNumber_Required & "</PhoneNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("</ContactInfo>")
+                _BuildXMLContainer.RequestBuilder.Append("</PickupDetails>")
+                _BuildXMLContainer.RequestBuilder.Append("</OnCallAir>")
             End If
 
             'UNW-E-8A4D8
             'Shipment-level COD
             If _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODOptionFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<COD>")
+                _BuildXMLContainer.RequestBuilder.Append("<COD>")
                 ' Both COD levels write CODCode 3. The level is given by where the element sits,
                 ' not by this value.
-                _BuildXMLContainer.LogBuilder.Append("<CODCode>3</CODCode>") 'Constant for shipment level COD as opposed to package level COD
+                _BuildXMLContainer.RequestBuilder.Append("<CODCode>3</CODCode>") 'Constant for shipment level COD as opposed to package level COD
                 'UNW-IP-4F236
-                _BuildXMLContainer.LogBuilder.Append("<CODFundsCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODFundType & "</CODFundsCode>")
-                _BuildXMLContainer.LogBuilder.Append("<CODAmount>")
-                _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODCurrencyCode.ToString & "</CurrencyCode>")
-                _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODMonetaryValue & "</MonetaryValue>")
-                _BuildXMLContainer.LogBuilder.Append("</CODAmount>")
-                _BuildXMLContainer.LogBuilder.Append("</COD>")
+                _BuildXMLContainer.RequestBuilder.Append("<CODFundsCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODFundType & "</CODFundsCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CODAmount>")
+                _BuildXMLContainer.RequestBuilder.Append("<CurrencyCode>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODCurrencyCode.ToString & "</CurrencyCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & _ShippingTransaction.ShipmentServiceOptions.ShipmentCOD_EUOringsOnly.CODMonetaryValue & "</MonetaryValue>")
+                _BuildXMLContainer.RequestBuilder.Append("</CODAmount>")
+                _BuildXMLContainer.RequestBuilder.Append("</COD>")
             End If
 
             'UNW-IP-9D0C4
@@ -1079,46 +1079,46 @@ Friend Class UpsShipmentProcessor
             If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReturnServiceCode = _PReturnServiceContainer.ReturnServiceCodes.ElectronicReturnLabel Then
                 ' Written only for an electronic return label. ValidateEmailNotifications has
                 ' checked that the recipient and from addresses are present.
-                _BuildXMLContainer.LogBuilder.Append("<LabelDelivery>")
+                _BuildXMLContainer.RequestBuilder.Append("<LabelDelivery>")
 
-                _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
-                _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailAddress_Required & "</EMailAddress>") 'TR:31709
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
-                _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromAddress_Required & "</FromEMailAddress>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName & "</FromName>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo & "</Memo>")
-                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject & "</Subject>")
-                _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
+                _BuildXMLContainer.RequestBuilder.Append("<EMailMessage>")
+                _BuildXMLContainer.RequestBuilder.Append("<EMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailAddress_Required & "</EMailAddress>") 'TR:31709
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                _BuildXMLContainer.RequestBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromAddress_Required & "</FromEMailAddress>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailFromName & "</FromName>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailMemo & "</Memo>")
+                If _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ElectronicReturnLabelInformation.EmailSubject & "</Subject>")
+                _BuildXMLContainer.RequestBuilder.Append("</EMailMessage>")
 
-                _BuildXMLContainer.LogBuilder.Append("</LabelDelivery>")
+                _BuildXMLContainer.RequestBuilder.Append("</LabelDelivery>")
             End If
 
 
             If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVEmailNotificationFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<Notification>")
-                _BuildXMLContainer.LogBuilder.Append("<NotificationCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode & "</NotificationCode>")
-                _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
+                _BuildXMLContainer.RequestBuilder.Append("<Notification>")
+                _BuildXMLContainer.RequestBuilder.Append("<NotificationCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.QVNotificationCode & "</NotificationCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<EMailMessage>")
 
                 ' Relies on ValidateEmailNotifications having reduced the list to at most 2 or 5
                 ' valid addresses joined by ";"; an empty list was already rejected.
                 Dim _EmailAddressesArray() As String = _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailAddresses_Required.Split(";"c)
                 For x As Integer = 0 To _EmailAddressesArray.Length - 1
-                    _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
+                    _BuildXMLContainer.RequestBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
                 Next
 
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress & "</FromEMailAddress>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName & "</FromName>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo & "</Memo>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject & "</Subject>")
-                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubjectCode <> _PQVEmailNotificationContainer.QVSubjectCodes.None Then _BuildXMLContainer.LogBuilder.Append("<SubjectCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.TranslateEmailSubjectCode & "</SubjectCode>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromAddress & "</FromEMailAddress>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FromName>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailFromName & "</FromName>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Memo>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailMemo & "</Memo>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Subject>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubject & "</Subject>")
+                If _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.EmailSubjectCode <> _PQVEmailNotificationContainer.QVSubjectCodes.None Then _BuildXMLContainer.RequestBuilder.Append("<SubjectCode>" & _ShippingTransaction.ShipmentServiceOptions.QVEmailNotificationInformation.TranslateEmailSubjectCode & "</SubjectCode>")
 
-                _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
-                _BuildXMLContainer.LogBuilder.Append("</Notification>")
+                _BuildXMLContainer.RequestBuilder.Append("</EMailMessage>")
+                _BuildXMLContainer.RequestBuilder.Append("</Notification>")
 
 
             End If
-            _BuildXMLContainer.LogBuilder.Append("</ShipmentServiceOptions>")
+            _BuildXMLContainer.RequestBuilder.Append("</ShipmentServiceOptions>")
         End If
         'END OF SHIPMENTSERVICEOPTIONS
 
@@ -1136,91 +1136,91 @@ Friend Class UpsShipmentProcessor
 
             _Pkg = CType(_ShippingTransaction.GetPackageDetailFromShipment(p), Package)
 
-            _BuildXMLContainer.LogBuilder.Append("<Package>")
-            _BuildXMLContainer.LogBuilder.Append("<PackagingType>")
+            _BuildXMLContainer.RequestBuilder.Append("<Package>")
+            _BuildXMLContainer.RequestBuilder.Append("<PackagingType>")
             ' The packaging code is written as the package holds it; no translation is done here.
-            _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.packagecodes & "</Code>")
-            _BuildXMLContainer.LogBuilder.Append("</PackagingType>")
+            _BuildXMLContainer.RequestBuilder.Append("<Code>" & _Pkg.packagecodes & "</Code>")
+            _BuildXMLContainer.RequestBuilder.Append("</PackagingType>")
 
             'OPTIONAL PACKAGE DESCRIPTION
-            If _Pkg.Description <> "" Then _BuildXMLContainer.LogBuilder.Append("<Description>" & _Pkg.Description & "</Description>")
+            If _Pkg.Description <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Description>" & _Pkg.Description & "</Description>")
             'conditionally required, only 1 dim is no dim, if 1 dim is present all dims required
             If _Pkg.DimensionHeight <> 0 OrElse _Pkg.DimensionLength <> 0 OrElse _Pkg.DimensionWidth <> 0 Then
 
                 ' The block is written when any one dimension is non-zero, and then all three are
                 ' written. A zero goes out as 0 rather than being left out.
-                _BuildXMLContainer.LogBuilder.Append("<Dimensions>")
+                _BuildXMLContainer.RequestBuilder.Append("<Dimensions>")
 
-                _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
-                _BuildXMLContainer.LogBuilder.Append("<Code>")
+                _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("<Code>")
 
                 ' Every unit other than INCHES is sent as CM.
                 If _Pkg.DimensionalUnitOfMeasure = Package.DimensionalUnitOfMeasures.INCHES Then
-                    _BuildXMLContainer.LogBuilder.Append("IN")
+                    _BuildXMLContainer.RequestBuilder.Append("IN")
                 Else
-                    _BuildXMLContainer.LogBuilder.Append("CM")
+                    _BuildXMLContainer.RequestBuilder.Append("CM")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("</Code>")
-                _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
+                _BuildXMLContainer.RequestBuilder.Append("</Code>")
+                _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
 
-                _BuildXMLContainer.LogBuilder.Append("<Length>" & _Pkg.DimensionLength & "</Length>")
-                _BuildXMLContainer.LogBuilder.Append("<Width>" & _Pkg.DimensionWidth & "</Width>")
-                _BuildXMLContainer.LogBuilder.Append("<Height>" & _Pkg.DimensionHeight & "</Height>")
+                _BuildXMLContainer.RequestBuilder.Append("<Length>" & _Pkg.DimensionLength & "</Length>")
+                _BuildXMLContainer.RequestBuilder.Append("<Width>" & _Pkg.DimensionWidth & "</Width>")
+                _BuildXMLContainer.RequestBuilder.Append("<Height>" & _Pkg.DimensionHeight & "</Height>")
 
-                _BuildXMLContainer.LogBuilder.Append("</Dimensions>")
+                _BuildXMLContainer.RequestBuilder.Append("</Dimensions>")
             End If
 
-            _BuildXMLContainer.LogBuilder.Append("<PackageWeight>")
-            _BuildXMLContainer.LogBuilder.Append("<UnitOfMeasurement>")
+            _BuildXMLContainer.RequestBuilder.Append("<PackageWeight>")
+            _BuildXMLContainer.RequestBuilder.Append("<UnitOfMeasurement>")
 
             ' The weight unit is the enum name; Weight_Required is written with no test for zero.
-            _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.WeightUnitOfMeasure.ToString & "</Code>")
+            _BuildXMLContainer.RequestBuilder.Append("<Code>" & _Pkg.WeightUnitOfMeasure.ToString & "</Code>")
 
 
-            _BuildXMLContainer.LogBuilder.Append("</UnitOfMeasurement>")
-            _BuildXMLContainer.LogBuilder.Append("<Weight>" & _Pkg.Weight_Required & "</Weight>")
-            _BuildXMLContainer.LogBuilder.Append("</PackageWeight>")
+            _BuildXMLContainer.RequestBuilder.Append("</UnitOfMeasurement>")
+            _BuildXMLContainer.RequestBuilder.Append("<Weight>" & _Pkg.Weight_Required & "</Weight>")
+            _BuildXMLContainer.RequestBuilder.Append("</PackageWeight>")
 
             'OPTIONAL
             If _Pkg.OverSizeIndicator = Package.OverSizeIndicators.LargePackage Then
                 ' Only the LargePackage value sends the indicator; every other oversize value
                 ' sends nothing.
-                _BuildXMLContainer.LogBuilder.Append("<LargePackageIndicator />")
+                _BuildXMLContainer.RequestBuilder.Append("<LargePackageIndicator />")
             End If
 
 
             If _Pkg.ReferenceField1.ReferenceNumberValue <> "" Then
 
-                _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<ReferenceNumber>")
                 ' ReferenceValueToBarCode holds a single field, so at most one of the four
                 ' reference numbers (two shipment, two package) gets the bar code indicator. None
                 ' does when there is no return service.
                 If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.PackageReferenceField1 Then
-                    _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BarCodeIndicator/>")
                 End If
                 If _Pkg.ReferenceField1.ReferenceNumberCode <> "" Then
-                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.ReferenceField1.ReferenceNumberCode & "</Code>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Code>" & _Pkg.ReferenceField1.ReferenceNumberCode & "</Code>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("<Value>" & _Pkg.ReferenceField1.ReferenceNumberValue & "</Value>")
-                _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<Value>" & _Pkg.ReferenceField1.ReferenceNumberValue & "</Value>")
+                _BuildXMLContainer.RequestBuilder.Append("</ReferenceNumber>")
 
             End If
 
             If _Pkg.ReferenceField2.ReferenceNumberValue <> "" Then
-                _BuildXMLContainer.LogBuilder.Append("<ReferenceNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<ReferenceNumber>")
                 If _ShippingTransaction.ReturnServiceInformation.ReturnServiceFlag = True AndAlso _ShippingTransaction.ReturnServiceInformation.ReferenceValueToBarCode = _PReturnServiceContainer.ReferenceFields.PackageReferenceField2 Then
-                    _BuildXMLContainer.LogBuilder.Append("<BarCodeIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<BarCodeIndicator/>")
                 End If
                 If _Pkg.ReferenceField2.ReferenceNumberCode <> "" Then
-                    _BuildXMLContainer.LogBuilder.Append("<Code>" & _Pkg.ReferenceField2.ReferenceNumberCode & "</Code>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Code>" & _Pkg.ReferenceField2.ReferenceNumberCode & "</Code>")
                 End If
-                _BuildXMLContainer.LogBuilder.Append("<Value>" & _Pkg.ReferenceField2.ReferenceNumberValue & "</Value>")
-                _BuildXMLContainer.LogBuilder.Append("</ReferenceNumber>")
+                _BuildXMLContainer.RequestBuilder.Append("<Value>" & _Pkg.ReferenceField2.ReferenceNumberValue & "</Value>")
+                _BuildXMLContainer.RequestBuilder.Append("</ReferenceNumber>")
             End If
 
             'OPTIONAL FIELD CHECKED
             If _Pkg.AdditionalHandlingRequiredFlag = True Then
-                _BuildXMLContainer.LogBuilder.Append("<AdditionalHandling/>")
+                _BuildXMLContainer.RequestBuilder.Append("<AdditionalHandling/>")
             End If
 
             'PACKAGE SERVICE OPTIONS (NODE 4)
@@ -1228,71 +1228,71 @@ Friend Class UpsShipmentProcessor
                 ' Keep this condition in step with the blocks inside. If a block is added without
                 ' its flag here, its element is never written. If a flag is added without a block,
                 ' an empty PackageServiceOptions element is sent.
-                _BuildXMLContainer.LogBuilder.Append("<PackageServiceOptions>")
+                _BuildXMLContainer.RequestBuilder.Append("<PackageServiceOptions>")
                 'DELIVERY CONFIRMATION
                 If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption <> _PDeliveryConfirmationContainer.DeliveryConfirmationOptions.None Then
-                    _BuildXMLContainer.LogBuilder.Append("<DeliveryConfirmation>")
-                    _BuildXMLContainer.LogBuilder.Append("<DCISType>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption & "</DCISType>")
-                    If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<DCISNumber>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber & "</DCISNumber>")
-                    _BuildXMLContainer.LogBuilder.Append("</DeliveryConfirmation>")
+                    _BuildXMLContainer.RequestBuilder.Append("<DeliveryConfirmation>")
+                    _BuildXMLContainer.RequestBuilder.Append("<DCISType>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationOption & "</DCISType>")
+                    If _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<DCISNumber>" & _Pkg.ServiceOptions.DeliveryConfirmationInformation.DeliveryConfirmationControlNumber & "</DCISNumber>")
+                    _BuildXMLContainer.RequestBuilder.Append("</DeliveryConfirmation>")
                 End If
                 'INSURED VALUE ( 0 = NO INSURED VALUE )
                 If _Pkg.ServiceOptions.InsuredMonetaryValue <> 0 Then
-                    _BuildXMLContainer.LogBuilder.Append("<InsuredValue>")
-                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.InsuredMonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
-                    _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.InsuredMonetaryValue & "</MonetaryValue>")
-                    _BuildXMLContainer.LogBuilder.Append("</InsuredValue>")
+                    _BuildXMLContainer.RequestBuilder.Append("<InsuredValue>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.InsuredMonetaryValueCurrencyCode.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.InsuredMonetaryValue & "</MonetaryValue>")
+                    _BuildXMLContainer.RequestBuilder.Append("</InsuredValue>")
                 End If
 
                 'PACKAGE-LEVEL COD
                 If _Pkg.ServiceOptions.CODInformation.CODOptionFlag = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<COD>")
+                    _BuildXMLContainer.RequestBuilder.Append("<COD>")
                     ' The same constant 3 is written for the shipment-level COD in
                     ' ShipmentServiceOptions.
-                    _BuildXMLContainer.LogBuilder.Append("<CODCode>3</CODCode>")  'Package-level cod
-                    _BuildXMLContainer.LogBuilder.Append("<CODFundsCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CODCode>3</CODCode>")  'Package-level cod
+                    _BuildXMLContainer.RequestBuilder.Append("<CODFundsCode>")
 
                     ' Check is sent as 0 and every other fund type as 8.
                     If _Pkg.ServiceOptions.CODInformation.CODFundType_Required = _PPackageCODContainer.CODFundTypes.Check Then
-                        _BuildXMLContainer.LogBuilder.Append("0")
+                        _BuildXMLContainer.RequestBuilder.Append("0")
                     Else
-                        _BuildXMLContainer.LogBuilder.Append("8")
+                        _BuildXMLContainer.RequestBuilder.Append("8")
                     End If
 
 
-                    _BuildXMLContainer.LogBuilder.Append("</CODFundsCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("</CODFundsCode>")
 
-                    _BuildXMLContainer.LogBuilder.Append("<CODAmount>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CODAmount>")
 
-                    _BuildXMLContainer.LogBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.CODInformation.CODCurrencyCode_Required.ToString & "</CurrencyCode>")
-                    _BuildXMLContainer.LogBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.CODInformation.CODMonetaryValue_Required & "</MonetaryValue>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CurrencyCode>" & _Pkg.ServiceOptions.CODInformation.CODCurrencyCode_Required.ToString & "</CurrencyCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<MonetaryValue>" & _Pkg.ServiceOptions.CODInformation.CODMonetaryValue_Required & "</MonetaryValue>")
 
-                    _BuildXMLContainer.LogBuilder.Append("</CODAmount>")
+                    _BuildXMLContainer.RequestBuilder.Append("</CODAmount>")
 
-                    _BuildXMLContainer.LogBuilder.Append("</COD>")
+                    _BuildXMLContainer.RequestBuilder.Append("</COD>")
                 End If
 
 
                 'VERBAL CONFIRMATION
                 If _Pkg.ServiceOptions.VerbalConfirmation.VerbalConfirmationFlag = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<VerbalConfirmation>")
+                    _BuildXMLContainer.RequestBuilder.Append("<VerbalConfirmation>")
                     ' ContactInfo is written only when a name or a phone number is present, and
                     ' each child only when its own value is non-empty. An empty VerbalConfirmation
                     ' element is sent when neither is set.
                     If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" OrElse _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then
-                        _BuildXMLContainer.LogBuilder.Append("<ContactInfo>")
-                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" Then _BuildXMLContainer.LogBuilder.Append("<Name>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactName & "</Name>")
+                        _BuildXMLContainer.RequestBuilder.Append("<ContactInfo>")
+                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactName <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Name>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactName & "</Name>")
                         'OPTIONAL FIELD
                         'CHECKED
-                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then _BuildXMLContainer.LogBuilder.Append("<PhoneNumber>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber & "</PhoneNumber>")
-                        _BuildXMLContainer.LogBuilder.Append("</ContactInfo>")
+                        If _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PhoneNumber>" & _Pkg.ServiceOptions.VerbalConfirmation.ContactPhoneNumber & "</PhoneNumber>")
+                        _BuildXMLContainer.RequestBuilder.Append("</ContactInfo>")
                     End If
-                    _BuildXMLContainer.LogBuilder.Append("</VerbalConfirmation>")
+                    _BuildXMLContainer.RequestBuilder.Append("</VerbalConfirmation>")
                 End If
                 '
                 'OPTIONAL PACKAGE-SERVICESERVICEOPTION (SHIPPER RELEASE)
                 If _Pkg.ServiceOptions.ShipperReleaseFlag = True Then
-                    _BuildXMLContainer.LogBuilder.Append("<ShipperReleaseIndicator/>")
+                    _BuildXMLContainer.RequestBuilder.Append("<ShipperReleaseIndicator/>")
                 End If
 
                 'UNW 9C980
@@ -1301,9 +1301,9 @@ Friend Class UpsShipmentProcessor
                     ' The receiver notification is a transaction setting, but it is written inside
                     ' each package. ValidateReturnServiceInformation limits return shipments to
                     ' one package, so it appears once.
-                    _BuildXMLContainer.LogBuilder.Append("<Notification>")
-                    _BuildXMLContainer.LogBuilder.Append("<NotificationCode>3</NotificationCode>") 'hard code based on disclaimer
-                    _BuildXMLContainer.LogBuilder.Append("<EMailMessage>")
+                    _BuildXMLContainer.RequestBuilder.Append("<Notification>")
+                    _BuildXMLContainer.RequestBuilder.Append("<NotificationCode>3</NotificationCode>") 'hard code based on disclaimer
+                    _BuildXMLContainer.RequestBuilder.Append("<EMailMessage>")
                     'UNW-z57F62
                     'EMAIL ADDRESSES
                     Dim _EmailAddressesArray() As String = _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailAddresses_Required.Split(";"c)
@@ -1311,41 +1311,41 @@ Friend Class UpsShipmentProcessor
                     ' 2 valid addresses joined by ";", so no empty or malformed entries reach this
                     ' loop.
                     For x As Integer = 0 To _EmailAddressesArray.Length - 1
-                        _BuildXMLContainer.LogBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
+                        _BuildXMLContainer.RequestBuilder.Append("<EMailAddress>" & _EmailAddressesArray(x) & "</EMailAddress>")
                     Next
 
 
                     'UNW-93084
                     'UNDELIVERABLE EMAIL ADDRESS
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.LogBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress <> "" Then _BuildXMLContainer.RequestBuilder.Append("<UndeliverableEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.UndeliverableEmailAddress & "</UndeliverableEMailAddress>")
 
                     'UNW-IP-36F72
                     'FROM EMAIL ADDRESS
-                    _BuildXMLContainer.LogBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromAddress_Required & "</FromEMailAddress>")
+                    _BuildXMLContainer.RequestBuilder.Append("<FromEMailAddress>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromAddress_Required & "</FromEMailAddress>")
 
                     'UNW-IP-9A7D5
                     'FROM NAME
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName <> "" Then _BuildXMLContainer.LogBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName & "</FromName>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName <> "" Then _BuildXMLContainer.RequestBuilder.Append("<FromName>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailFromName & "</FromName>")
                     'UNW-9CC91
                     'MEMO
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo <> "" Then _BuildXMLContainer.LogBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo & "</Memo>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Memo>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailMemo & "</Memo>")
                     'UNW-IP-5BB10
                     'SUBJECT
-                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject <> "" Then _BuildXMLContainer.LogBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject & "</Subject>")
+                    If _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject <> "" Then _BuildXMLContainer.RequestBuilder.Append("<Subject>" & _ShippingTransaction.ReturnServiceInformation.ReceiverReturnNotification.EmailSubject & "</Subject>")
 
-                    _BuildXMLContainer.LogBuilder.Append("</EMailMessage>")
-                    _BuildXMLContainer.LogBuilder.Append("</Notification>")
+                    _BuildXMLContainer.RequestBuilder.Append("</EMailMessage>")
+                    _BuildXMLContainer.RequestBuilder.Append("</Notification>")
                 End If
 
-                _BuildXMLContainer.LogBuilder.Append("</PackageServiceOptions>")
+                _BuildXMLContainer.RequestBuilder.Append("</PackageServiceOptions>")
             End If
 
-            _BuildXMLContainer.LogBuilder.Append("</Package>")
+            _BuildXMLContainer.RequestBuilder.Append("</Package>")
         Next p
 
 
-        _BuildXMLContainer.LogBuilder.Append("</Shipment>")
-        _BuildXMLContainer.LogBuilder.Append("</ShipmentConfirmRequest>")
+        _BuildXMLContainer.RequestBuilder.Append("</Shipment>")
+        _BuildXMLContainer.RequestBuilder.Append("</ShipmentConfirmRequest>")
 
     End Sub
 
@@ -1445,7 +1445,7 @@ Friend Class UpsShipmentProcessor
         End If
 
         'Prepare the response to the application that called us
-        _ShipmentResponse._requestXmlDoc = _BuildXMLContainer.LogBuilder.ToString
+        _ShipmentResponse._requestXmlDoc = _BuildXMLContainer.RequestBuilder.ToString
         _ShipmentResponse._responseXmlDoc = _BuildXMLContainer.XMLResponse.OuterXml
 
         Return _ShipmentResponse
@@ -1751,7 +1751,7 @@ Friend Class UpsShipmentProcessor
 
 
         'Prepare the response to the application that called us
-        _VoidResponse.SOAPRequest = _BuildXMLContainer.LogBuilder.ToString
+        _VoidResponse.SOAPRequest = _BuildXMLContainer.RequestBuilder.ToString
         _VoidResponse.SOAPResponse = _BuildXMLContainer.XMLResponse.OuterXml
 
         Return _VoidResponse
@@ -1844,7 +1844,7 @@ Friend Class UpsShipmentProcessor
         End If
 
         'Prepare the response to the application that called us
-        _ShipConfirmResponse._requestXmlDoc = _BuildXMLContainer.LogBuilder.ToString
+        _ShipConfirmResponse._requestXmlDoc = _BuildXMLContainer.RequestBuilder.ToString
         ' These lines run after any error object has replaced _ShipConfirmResponse, so the request
         ' text, the reply and the test-server flag are kept on failed confirms too.
         ' ProcessShipAccept reads _confirmationFlag to refuse a confirm that was made on the test

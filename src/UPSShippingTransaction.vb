@@ -161,7 +161,7 @@ Public Class UPSShippingTransaction
 				' Express has two codes. It maps to 01 when the shipper is in CA, or when an
 				' alternate ship-from is flagged with country CA; otherwise it maps to 07. The
 				' alternate country is read only when its flag is set.
-				If (objAlternateShipFromInfo.AlternateShipFromFlag AndAlso objAlternateShipFromInfo.CountryCode.ToString = "CA") OrElse objShipperData.CountryCode = "CA" Then
+				If (objAlternateShipFromInfo.AlternateShipFromFlag AndAlso objAlternateShipFromInfo.CountryCode = "CA") OrElse objShipperData.CountryCode = "CA" Then
 					result = "01"
 				Else
 					result = "07"

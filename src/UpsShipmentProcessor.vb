@@ -707,7 +707,7 @@ Friend Class UpsShipmentProcessor
             _BuildXMLContainer.RequestBuilder.Append("<City>" & .City & "</City>")
             If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
             If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+            _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
 
             ' ResidentialAddress is an empty element and has to stay inside Address.
             If .ResidentialFlag = True Then _BuildXMLContainer.RequestBuilder.Append("<ResidentialAddress/>")
@@ -739,7 +739,7 @@ Friend Class UpsShipmentProcessor
                 _BuildXMLContainer.RequestBuilder.Append("<City>" & .City & "</City>")
                 If .StateProvinceCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<StateProvinceCode>" & .StateProvinceCode & "</StateProvinceCode>")
                 If .PostalCode <> "" Then _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & .PostalCode & "</PostalCode>")
-                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & .CountryCode & "</CountryCode>")
                 _BuildXMLContainer.RequestBuilder.Append("</Address>")
                 _BuildXMLContainer.RequestBuilder.Append("</ShipFrom>")
             End With
@@ -850,7 +850,7 @@ Friend Class UpsShipmentProcessor
                 _BuildXMLContainer.RequestBuilder.Append("<ThirdParty>")
                 _BuildXMLContainer.RequestBuilder.Append("<Address>")
                 _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.PostalCode & "</PostalCode>")
-                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode.ToString & "</CountryCode>")
+                _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.TransportationPaymentInformation_Required.ThirdPartyShipperBillingInformation.CountryCode & "</CountryCode>")
                 _BuildXMLContainer.RequestBuilder.Append("</Address>")
                 _BuildXMLContainer.RequestBuilder.Append("</ThirdParty>")
                 _BuildXMLContainer.RequestBuilder.Append("</BillThirdPartyShipper>")
@@ -928,7 +928,7 @@ Friend Class UpsShipmentProcessor
                     _BuildXMLContainer.RequestBuilder.Append("<ThirdParty>")
                     _BuildXMLContainer.RequestBuilder.Append("<Address>")
                     _BuildXMLContainer.RequestBuilder.Append("<PostalCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.PostalCode & "</PostalCode>")
-                    _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode.ToString & "</CountryCode>")
+                    _BuildXMLContainer.RequestBuilder.Append("<CountryCode>" & _ShippingTransaction.ShipmentPaymentInformation.DutiesAndTaxesPaymentInformation.ThirdPartyConsigneeBillingInformation.CountryCode & "</CountryCode>")
                     _BuildXMLContainer.RequestBuilder.Append("</Address>")
                     _BuildXMLContainer.RequestBuilder.Append("</ThirdParty>")
                     _BuildXMLContainer.RequestBuilder.Append("</BillThirdPartyConsignee>")
@@ -1134,7 +1134,7 @@ Friend Class UpsShipmentProcessor
         ' at least one Package element.
         For p = 0 To _ShippingTransaction.GetTotalPackageCountInShipment - 1
 
-            _Pkg = CType(_ShippingTransaction.GetPackageDetailFromShipment(p), Package)
+            _Pkg = _ShippingTransaction.GetPackageDetailFromShipment(p)
 
             _BuildXMLContainer.RequestBuilder.Append("<Package>")
             _BuildXMLContainer.RequestBuilder.Append("<PackagingType>")
@@ -2677,15 +2677,15 @@ Friend Class UpsShipmentProcessor
         ' two-letter codes. Each region uses its own UpsShippingHelpers lookup, so the same
         ' ServiceTypes value can give a different code for each origin.
         If _CountryCode = "US" Then
-            _ServiceCode = UpsShippingHelpers.GetCompleteServiceCode(_Service)
+            _ServiceCode = UpsShippingHelpers.GetUSOriginServiceCode(_Service)
         ElseIf _CountryCode = "CA" Then
-            _ServiceCode = UpsShippingHelpers.GetLegacyServiceCode(_Service)
+            _ServiceCode = UpsShippingHelpers.GetCanadaOriginServiceCode(_Service)
         ElseIf _CountryCode = "MX" Then
-            _ServiceCode = UpsShippingHelpers.GetExpressServiceCode(_Service)
+            _ServiceCode = UpsShippingHelpers.GetMexicoOriginServiceCode(_Service)
         ElseIf _CountryCode = "PR" Then
-            _ServiceCode = UpsShippingHelpers.GetFullServiceCode(_Service)
+            _ServiceCode = UpsShippingHelpers.GetPuertoRicoOriginServiceCode(_Service)
         ElseIf UpsShippingHelpers.IsEuropeanUnionCountry(_CountryCode) Then
-            _ServiceCode = UpsShippingHelpers.GetTodayServiceCode(_Service, _CountryCode)
+            _ServiceCode = UpsShippingHelpers.GetEuropeanUnionOriginServiceCode(_Service, _CountryCode)
         Else
             _ServiceCode = UpsShippingHelpers.GetWorldWideServiceCode(_Service)
         End If

@@ -432,10 +432,10 @@ Module UpsShippingHelpers
     End Function
 
     ''' <summary>
-    ''' Express maps to "07" here but to "01" in GetLegacyServiceCode. Use the table that matches
-    ''' the request being built.
+    ''' Express maps to "07" here but to "01" in GetCanadaOriginServiceCode. Use the table that
+    ''' matches the shipment's origin.
     ''' </summary>
-    Friend Function GetExpressServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
+    Friend Function GetMexicoOriginServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
 
         Dim code As String = ""
 
@@ -454,7 +454,7 @@ Module UpsShippingHelpers
     ''' The same member can map differently across tables, so this table must not be swapped for
     ''' another.
     ''' </summary>
-    Friend Function GetFullServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
+    Friend Function GetPuertoRicoOriginServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
 
         Dim code As String = ""
 
@@ -477,7 +477,7 @@ Module UpsShippingHelpers
     ''' The Today services get a code only when countryCode is exactly "PL", compared
     ''' case-sensitively. Any other value, including "pl", leaves those services at "".
     ''' </summary>
-    Friend Function GetTodayServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes, ByVal countryCode As String) As String
+    Friend Function GetEuropeanUnionOriginServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes, ByVal countryCode As String) As String
 
         Dim code As String = ""
 
@@ -505,9 +505,9 @@ Module UpsShippingHelpers
 
     ''' <summary>
     ''' Express and Expedited map to "01" and "02" here, unlike the "07" and "08" they get in the
-    ''' express and today tables.
+    ''' Mexico and European Union tables.
     ''' </summary>
-    Friend Function GetLegacyServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
+    Friend Function GetCanadaOriginServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
         ' translate service constant to 2 character service code
 
         Dim code As String = ""
@@ -529,10 +529,10 @@ Module UpsShippingHelpers
     End Function
 
     ''' <summary>
-    ''' Superset of GetFullServiceCode, adding Standard, ThreeDaySelect, NextDayAirSaver and
+    ''' Superset of GetPuertoRicoOriginServiceCode, adding Standard, ThreeDaySelect, NextDayAirSaver and
     ''' SecondDayAirAM.
     ''' </summary>
-    Friend Function GetCompleteServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
+    Friend Function GetUSOriginServiceCode(ByVal serviceType As ShippingTransaction.ServiceTypes) As String
 
         Dim code As String = ""
 
